@@ -57,22 +57,22 @@ Partial Public Class Form1
             Panel2.Text = "error locking"
         End If
     End Sub
-    Private Sub MappedDrivesMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MappedDrivesMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MappedDrivesMenu.Click
         ' The mapped drives list sits on the printers tab, so that tab is shown first.
         Tabholder1.SelectTab(printers)
         Me.Refresh()
         mappings.Items.Clear()
-        GetMappedDrives(PC.CurrentUser)
+        GetMappedDrives(PC.CurrentUserSID)
     End Sub
-    Private Sub StartUpProgramsMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub StartUpProgramsMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartUpProgramsMenuItem.Click
         Tabholder1.SelectTab(startup)
         Me.Refresh()
         StartUpCommands()
     End Sub
-    Private Sub TelnetMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TelnetMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TelnetMenu.Click
         RunTelnet(PC.Name)
     End Sub
-    Private Sub NetSendMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub NetSendMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles NetSendMenu.Click
         ' Remembers the current tab so it can be reselected later. AcceptButton is cleared so that
         ' Enter in the message tab does not press the default button.
         iTabIndex = Tabholder1.SelectedIndex
@@ -285,43 +285,43 @@ Partial Public Class Form1
     Private Sub GPResultToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GPResultToolStripMenuItem.Click
         Launch_GPResult()
     End Sub
-    Private Sub OperatingSystemToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OperatingSystemToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OperatingSystemToolStripMenuItem.Click
         Tabholder1.SelectTab(os)
     End Sub
-    Private Sub NetworkToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub NetworkToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NetworkToolStripMenuItem.Click
         Tabholder1.SelectTab(network)
     End Sub
-    Private Sub ServicesToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ServicesToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ServicesToolStripMenuItem1.Click
         Tabholder1.SelectTab(services)
     End Sub
-    Private Sub ProcessesToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ProcessesToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ProcessesToolStripMenuItem.Click
         Tabholder1.SelectTab(processes)
     End Sub
-    Private Sub SoftwareToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub SoftwareToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SoftwareToolStripMenuItem.Click
         Tabholder1.SelectTab(software)
     End Sub
-    Private Sub PrintersToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub PrintersToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PrintersToolStripMenuItem.Click
         Tabholder1.SelectTab(printers)
     End Sub
-    Private Sub MappedDrivesToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MappedDrivesToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MappedDrivesToolStripMenuItem.Click
         Tabholder1.SelectTab(printers)
     End Sub
-    Private Sub MessageToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MessageToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MessageToolStripMenuItem.Click
         Tabholder1.SelectTab(message)
     End Sub
-    Private Sub StartupToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub StartupToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StartupToolStripMenuItem.Click
         Tabholder1.SelectTab(startup)
     End Sub
-    Private Sub ADUserToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ADUserToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ADUserToolStripMenuItem.Click
         Tabholder1.SelectTab(aduser)
     End Sub
     Private Sub GroupPolicyToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GroupPolicyToolStripMenuItem.Click
         Tabholder1.SelectTab(gpo)
     End Sub
-    Private Sub ToolsToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ToolsToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolsToolStripMenuItem1.Click
         Tabholder1.SelectTab(tools)
     End Sub
-    Private Sub TestToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub TestToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TestToolStripMenuItem.Click
         Tabholder1.SelectTab(test)
     End Sub
     Private Sub DeployToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DeployToolStripMenuItem.Click
@@ -334,10 +334,10 @@ Partial Public Class Form1
 
 #Region "About tab"
 
-    Private Sub LinkLabel1_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
+    Private Sub LinkLabel1_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked
         Process.Start("mailto:helpdesk@support.example")
     End Sub
-    Private Sub LinkLabel2_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
+    Private Sub LinkLabel2_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel2.LinkClicked
         Process.Start("http://www.homepage.example/")
     End Sub
 #End Region

@@ -139,7 +139,7 @@ Partial Public Class Form1
             End If
             ' Builds the admin share path: SystemDirectory "C:\Windows\system32" becomes
             ' "\\name\C$\Windows\system32".
-            toLocation = "\\" & pc.Name & "\" & Replace(PC.SystemDirectory, ":", "$")
+            toLocation = "\\" & pc.Name & "\" & PC.SystemDirectory.Replace(":", "$")
             System.IO.File.Copy(strCommand, toLocation & "\" & CommandOnly, OverWriteExisting)
         End If
 
@@ -260,7 +260,7 @@ Partial Public Class Form1
         End If
         Return filepath
     End Function
-    Private Sub Tabholder1_Selecting(ByVal sender As Object, ByVal e As System.Windows.Forms.TabControlCancelEventArgs)
+    Private Sub Tabholder1_Selecting(ByVal sender As Object, ByVal e As System.Windows.Forms.TabControlCancelEventArgs) Handles Tabholder1.Selecting
         ' Sets the button that Enter triggers for each tab. The gpo tab also loads its debug
         ' setting.
         Select Case LCase(Tabholder1.SelectedTab.Name)
@@ -411,7 +411,7 @@ Partial Public Class Form1
         ToolStrip1.Enabled = True
         SaveToolStripMenuItem.Enabled = True
         AppendToolStripMenuItem.Enabled = True
-        RenameArea.Enabled = True
+        RenameGroupBox.Enabled = True
         HWButton.Enabled = True
         addshare.Enabled = True
         software_button.Enabled = True

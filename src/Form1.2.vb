@@ -9,7 +9,7 @@ Imports System.ServiceProcess
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Private Sub LabelBoot_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub LabelBoot_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LabelBoot.Click
         'Last Boot Time Label has been clicked. 
         If Me.ConnectionExists Then
             ' The mode is read from the label text. Showing LastBootTime means boot mode; any
@@ -73,7 +73,7 @@ Partial Public Class Form1
 #End Region
 #Region "Hardware"
 
-    Private Sub HWButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub HWButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HWButton.Click
         ' The button is re-enabled only at the end of UpdateHWInfo.
         HWButton.Enabled = False ' disabled the nutton until retrieval is complete
         Call RefreshHardware()

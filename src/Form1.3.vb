@@ -605,11 +605,11 @@ Partial Public Class Form1
         Panel2.Text = "ready"
     End Sub
 
-    Private Sub networkupdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub networkupdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles networkupdate.Click
         WMINetwork()
     End Sub
 
-    Private Sub staticdnsbutton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub staticdnsbutton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles staticdnsbutton.Click
         Me.Cursor = Cursors.WaitCursor
 
         ' Disabled to block repeat clicks while writing. Every exit path enables it again.

@@ -69,7 +69,7 @@ Partial Public Class Form1
             MsgBox("An error occurred: " & ex.Message)
         End Try
     End Sub
-    Private Sub dhcpbutton_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub dhcpbutton_Click(sender As System.Object, e As System.EventArgs) Handles dhcpbutton.Click
         Me.Cursor = Cursors.WaitCursor
         Try
             ' EnableDHCP runs on its own thread so that a call which has not returned after 5
@@ -118,7 +118,7 @@ Partial Public Class Form1
             MsgBox("An error occurred: " & ex.Message)
         End Try
     End Sub
-    Private Sub primdnssetbutton_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub primdnssetbutton_Click(sender As System.Object, e As System.EventArgs) Handles primdnssetbutton.Click
         Me.Cursor = Cursors.WaitCursor
         primdnssetbutton.Enabled = False
         Try
@@ -133,16 +133,16 @@ Partial Public Class Form1
         Me.Cursor = Cursors.Default
     End Sub
 
-    Private Sub suffix_TextChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub suffix_TextChanged(sender As System.Object, e As System.EventArgs) Handles suffix.TextChanged
         primdnssetbutton.Enabled = True
     End Sub
 
-    Private Sub suffix_DoubleClick(sender As Object, e As System.EventArgs)
+    Private Sub suffix_DoubleClick(sender As Object, e As System.EventArgs) Handles suffix.DoubleClick
         ' Double-click fills in the current user's DNS domain as a shortcut; it still has to be
         ' saved with the button.
         suffix.Text = synevelUser.DNSdomain
     End Sub
-    Private Sub staticbutton_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub staticbutton_Click(sender As System.Object, e As System.EventArgs) Handles staticbutton.Click
         Cursor = Cursors.WaitCursor
         ' The static address is applied by a script that runs on the remote computer. The 3-second
         ' pause gives it time to run before the form reconnects and reloads the settings.
@@ -231,7 +231,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub dnssearchbutton_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub dnssearchbutton_Click(sender As System.Object, e As System.EventArgs) Handles dnssearchbutton.Click
         Me.Cursor = Cursors.WaitCursor
         dnssearchbutton.Enabled = False
 
@@ -278,7 +278,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub sfx1_TextChanged(sender As Object, e As System.EventArgs)
+    Private Sub sfx1_TextChanged(sender As Object, e As System.EventArgs) Handles sfx1.TextChanged
         ' More than two characters are needed before Add is enabled: "a.b" enables it, "ab" does
         ' not.
         If sfx1.Text.Length > 2 Then
@@ -288,7 +288,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub macaddress_MouseDoubleClick(sender As Object, e As System.Windows.Forms.MouseEventArgs)
+    Private Sub macaddress_MouseDoubleClick(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles macaddress.MouseDoubleClick
         If ConnectionExists Then
             ' Each double-click switches the display between the colon-separated MAC address and
             ' the same address with the colons removed.
@@ -328,7 +328,7 @@ Partial Public Class Form1
     ' Declarations
     Dim SvcDataTable As DataTable
     Private m_Svc_SortingColumn As ColumnHeader
-    Private Sub refreshsvc_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub refreshsvc_Click(sender As System.Object, e As System.EventArgs) Handles refreshsvc.Click
         RefreshServices()
         'disable textbox from enter key
         AcceptButton = Nothing

@@ -105,11 +105,11 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub RefreshMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub RefreshMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RefreshMenu.Click
         RefreshServices()
     End Sub
 
-    Private Sub AutomaticMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub AutomaticMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AutomaticMenu.Click
         Refresh()
         ' An already checked item is the current mode, so no WMI call is made.
         If AutomaticMenu.Checked = True Then
@@ -127,7 +127,7 @@ Partial Public Class Form1
         Cursor = Cursors.Default
     End Sub
 
-    Private Sub ManualMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ManualMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ManualMenu.Click
         Refresh()
         If ManualMenu.Checked = True Then
             Exit Sub
@@ -143,7 +143,7 @@ Partial Public Class Form1
         Cursor = Cursors.Default
     End Sub
 
-    Private Sub DisabledMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub DisabledMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DisabledMenu.Click
         Refresh()
         If DisabledMenu.Checked = True Then
             Exit Sub
@@ -215,7 +215,7 @@ Partial Public Class Form1
 
 #Region " Process Panel Events "
 
-    Private Sub ProcessRefresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ProcessRefresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ProcessRefresh.Click
         RefreshProcesses()
         ' Clearing AcceptButton lets Enter reach ListView_Processes_KeyDown instead of being taken
         ' by a form default button.
@@ -633,7 +633,7 @@ Partial Public Class Form1
 
 #Region " Run New Proceess Events "
 
-    Private Sub RunNewProcess_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub RunNewProcess_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RunNewProcess.Click
 
         Cursor = Cursors.WaitCursor
 

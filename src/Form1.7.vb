@@ -69,7 +69,7 @@ Partial Public Class Form1
 
 #Region "Software"
 
-    Private Sub software_button_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub software_button_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles software_button.Click
 
         swListView.Items.Clear()
         sw_Wait_Panel.Visible = True
@@ -404,7 +404,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' Re-filters the rows already in swDataTable without reading the registry again.
     ''' </summary>
-    Private Sub ShowUpdates_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub ShowUpdates_CheckedChanged(sender As Object, e As EventArgs) Handles ShowUpdates.CheckedChanged
 
         swListView.Items.Clear()
         FillSwListView(ShowUpdates.Checked)
@@ -415,7 +415,7 @@ Partial Public Class Form1
 
 #Region "Printers"
 
-    Private Sub printerRefresh_Click(sender As Object, e As EventArgs)
+    Private Sub printerRefresh_Click(sender As Object, e As EventArgs) Handles printerRefresh.Click
         RefreshPrinters()
     End Sub
 
@@ -511,7 +511,7 @@ Partial Public Class Form1
         Next
     End Sub
 
-    Private Sub printerGrid_MouseDown(sender As Object, e As MouseEventArgs)
+    Private Sub printerGrid_MouseDown(sender As Object, e As MouseEventArgs) Handles printerGrid.MouseDown
         If e.Button = MouseButtons.Right Then
             Dim ht As DataGridView.HitTestInfo = sender.HitTest(e.X, e.Y)
             If ht.Type = DataGridViewHitTestType.Cell Then
@@ -540,7 +540,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub ptrproperties_Click(sender As Object, e As EventArgs)
+    Private Sub ptrproperties_Click(sender As Object, e As EventArgs) Handles ptrproperties.Click
         ' Rows from the WMI list carry no server name, so the remote PC itself is used. This
         ' overwrites sServer until the next right-click on a cell.
         If sServer = "Local" Or sServer = "Network" Then sServer = PC.Name
@@ -552,23 +552,23 @@ Partial Public Class Form1
         Shell("rundll32 printui.dll, PrintUIEntry /p /n""\\" & strcomputer & "\" & strprinter & """", vbHide)
     End Sub
 
-    Private Sub ptsvrproperties_Click(sender As Object, e As EventArgs)
+    Private Sub ptsvrproperties_Click(sender As Object, e As EventArgs) Handles ptsvrproperties.Click
         If sServer = "Local" Or sServer = "Network" Then sServer = PC.Name
         Shell("rundll32 printui.dll, PrintUIEntry /s /t1 /n\\" & sServer, vbHide)
     End Sub
 
-    Private Sub addptr_Click(sender As Object, e As EventArgs)
+    Private Sub addptr_Click(sender As Object, e As EventArgs) Handles addptr.Click
         Shell("rundll32 printui.dll, PrintUIEntry /il /c\\" & PC.Name, vbHide)
         WriteLog(PC.Name & " - Add printer wizard launched")
     End Sub
 
-    Private Sub addnwkptr_Click(sender As Object, e As EventArgs)
+    Private Sub addnwkptr_Click(sender As Object, e As EventArgs) Handles addnwkptrMenuItem.Click
         addthisprinter.Enabled = True
         AddPrinterButton.Enabled = True
         addthisprinter.BackColor = Color.White
     End Sub
 
-    Private Sub ptrrefresh_Click(sender As Object, e As EventArgs)
+    Private Sub ptrrefresh_Click(sender As Object, e As EventArgs) Handles ptrrefresh.Click
         RefreshPrinters()
     End Sub
 

@@ -30,7 +30,7 @@ Private sDrivesInUse As String
 #Region " WS_Admin_Tools code "
 
 #Region "Delete Local Printer"
-    Private Sub DeletePrinterMenu_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub DeletePrinterMenu_Click(ByVal sender As Object, ByVal e As EventArgs) Handles DeletePrinterMenu.Click
         Me.Cursor = Cursors.WaitCursor
         Me.Refresh()
         ' Registry removal is tried first and WMI is the fallback. Either way the Spooler is
@@ -195,7 +195,7 @@ Private sDrivesInUse As String
         RefreshPrinters()
     End Sub
 
-    Private Sub printerGrid_MouseLeave(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub printerGrid_MouseLeave(ByVal sender As Object, ByVal e As EventArgs) Handles printerGrid.MouseLeave
         printerGrid.ClearSelection()
     End Sub
 
@@ -240,7 +240,7 @@ Private sDrivesInUse As String
 #End Region
 
 #Region " Mapped Drives "
-    Private Sub MappedDrivesButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub MappedDrivesButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MappedDrivesButton.Click
         Me.Cursor = Cursors.WaitCursor
         mappings.Items.Clear()
 
@@ -326,7 +326,7 @@ Private sDrivesInUse As String
         End Try
     End Sub
 
-    Private Sub mappings_MouseDoubleClick(ByVal sender As Object, ByVal e As Windows.Forms.MouseEventArgs)
+    Private Sub mappings_MouseDoubleClick(ByVal sender As Object, ByVal e As Windows.Forms.MouseEventArgs) Handles mappings.MouseDoubleClick
         Try
             ' This literal must match the placeholder GetMappedDrives adds.
             If mappings.SelectedItem.ToString = "no mapped drives" Then Exit Sub
@@ -341,7 +341,7 @@ Private sDrivesInUse As String
         End Try
     End Sub
 
-    Private Sub addmappeddrive_button_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub addmappeddrive_button_Click(ByVal sender As Object, ByVal e As EventArgs) Handles addmappeddrive_button.Click
 
         Dim letter As String = Mid(UCase(addmappeddrive_letter.Text), 1, 1)
         Dim UNC_Path As String = addmappeddrive_path.Text
@@ -523,7 +523,7 @@ Private sDrivesInUse As String
             MsgBox("add mapped drive failed. " & vbNewLine & ex.Message)
         End Try
     End Sub
-    Private Sub deletemappeddrive_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub deletemappeddrive_Click(ByVal sender As Object, ByVal e As EventArgs) Handles deletemappeddrive.Click
         ' The first character of the selected item is its drive letter.
         Dim letter As String = Mid(UCase((Trim(mappings.SelectedItem.ToString))), 1, 1)
         Try
@@ -552,7 +552,7 @@ Private sDrivesInUse As String
         End Try
     End Sub
 
-    Private Sub addmappeddrive_letter_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub addmappeddrive_letter_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles addmappeddrive_letter.TextChanged
         addmappeddrive_letter.Text = UCase(addmappeddrive_letter.Text)
         addmappeddrive_letter.Select(2, 1)    '2 is required to move to end
     End Sub

@@ -47,7 +47,7 @@ Partial Public Class Form1
             GetTotalFileSize(subfolder)
         Next
     End Sub
-    Private Sub Save_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Save_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Save_Button.Click
         If defHW.Checked = True Then
             My.Settings.hw = True
         Else
@@ -129,11 +129,11 @@ Partial Public Class Form1
     Private Sub downloaderror()
         MsgBox("Unable to download/install the file. You should download PSexec.exe manually and place" & vbCrLf & "in the folder: '" & My.Application.Info.DirectoryPath & "\files'")
     End Sub
-    Private Sub PrefCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub PrefCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PrefCancel.Click
         LoadSettings()
         Tabholder1.SelectTab(iTabIndex)
     End Sub
-    Private Sub aboutOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub aboutOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles aboutOK.Click
         Tabholder1.SelectTab(os)
     End Sub
     Private Sub PerfMonToolStripButton1_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripButton1.Click
@@ -356,7 +356,7 @@ Partial Public Class Form1
     Private Sub ButtonClear_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonClear.MouseLeave
         ButtonClear.BackColor = SystemColors.InactiveCaption
     End Sub
-    Private Sub Button1_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub Button1_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Button1.Click
         Tabholder1.SelectedIndex = 0
     End Sub
     Private Sub NewToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles NewToolStripMenuItem.Click
@@ -503,7 +503,7 @@ Partial Public Class Form1
         End If
 
     End Sub
-    Private Sub ClearHistoryToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ClearHistoryToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ClearHistoryToolStripMenuItem.Click
         Me.Refresh()
         computername.Items.Clear()
         computername.AutoCompleteCustomSource.Clear()
@@ -592,7 +592,7 @@ Partial Public Class Form1
         Me.Refresh()
         MMC_Snap_in("fsmgmt")
     End Sub
-    Private Sub RSOPReportToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub RSOPReportToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RSOPReportToolStripMenuItem.Click
         Me.Refresh()
         Launch_GPMRSOP()
     End Sub
@@ -608,11 +608,11 @@ Partial Public Class Form1
             p.Start()
         End If
     End Sub
-    Private Sub TurnOffToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub TurnOffToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles TurnOffToolStripMenuItem.Click
         Me.Refresh()
         RebootPC(Win32ShutdownFlag.Shutdown)
     End Sub
-    Private Sub RestartToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub RestartToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RestartToolStripMenuItem.Click
         Me.Refresh()
         RebootPC(Win32ShutdownFlag.Reboot)
     End Sub

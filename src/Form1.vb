@@ -225,7 +225,7 @@ Partial Public Class Form1
         End Try
     End Sub
 
-    Private Sub ielabel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ielabel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ielabel.Click
         If String.IsNullOrEmpty(PC.Name) Then
             Exit Sub
         End If
@@ -243,7 +243,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub ie_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ie_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ie.MouseEnter
         If PC.Name <> Nothing Then
             ' With no proxy set, hovering leaves the version shown.
             If PC.IEProxy = "" Then
@@ -253,7 +253,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub ie_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ie_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ie.MouseLeave
         If PC.Name <> Nothing Then
             If PC.IEProxy = "" Then
             ElseIf ielabel.Text = "ie version" Then
@@ -262,7 +262,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub Label_OS_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub Label_OS_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Label_OS.MouseDoubleClick
         If PC.Name Is Nothing Then Exit Sub
         If Not String.IsNullOrEmpty(PC.OperatingSystem) AndAlso Not String.IsNullOrEmpty(PC.OSVersion) Then
             If Label_OS.Text = PC.OSVersion Then
@@ -273,7 +273,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub LabelOS_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub LabelOS_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LabelOS.Click
         If PC.Name Is Nothing Then Exit Sub
         If Not String.IsNullOrEmpty(PC.OperatingSystem) AndAlso Not String.IsNullOrEmpty(PC.OSVersion) Then
             If Label_OS.Text = PC.OSVersion Then
@@ -398,12 +398,12 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub Button_openshare_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button_openshare_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_openshare.Click
         Call openfolder("\\" & PC.Name & "\" & Share_Name)
         WriteLog(PC.Name & " - " & Share_Name & " accessed")
     End Sub
 
-    Private Sub addshare_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub addshare_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles addshare.Click
         ' Shell waits for the wizard to close, so the refresh that follows sees any new share.
         Shell("SHRPUBW.EXE /s " & PC.Name, AppWinStyle.NormalFocus, True)
         Call refreshShares()
@@ -427,7 +427,7 @@ Partial Public Class Form1
         End Try
     End Sub
 
-    Private Sub delete_Share_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub delete_Share_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles delete_Share.Click
         If MsgBox("Are you sure you want to delete" & vbCrLf & "the selected share?", MsgBoxStyle.YesNo + MsgBoxStyle.Question, "DELETE " & UCase(Share_Name) & " ?") = MsgBoxResult.Yes Then
             DeleteShare(Share_Name)
             refreshShares()
@@ -560,7 +560,7 @@ Partial Public Class Form1
     End Sub
 #End Region
 
-    Private Sub Label_User_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Label_User_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Label_User.MouseEnter
         If Label_User.Text = "" Then Exit Sub
         ' The shown text is saved so MouseLeave can restore it. An empty currentUser means there
         ' is nothing to restore.
@@ -573,13 +573,13 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub Label_User_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Label_User_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Label_User.MouseLeave
         If String.IsNullOrEmpty(currentUser) Then Exit Sub
         Label_User.Text = currentUser
         currentUser = String.Empty
     End Sub
 
-    Private Sub Label_User_DoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Label_User_DoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Label_User.DoubleClick
         If FormCleared = True Then Exit Sub
         If Label_User.Text = "no one is logged on" Then Exit Sub
         If PC.CurrentUserSID = "" Then Exit Sub
@@ -592,7 +592,7 @@ Partial Public Class Form1
     Friend WithEvents RemoteSystemTimer As System.Windows.Forms.Timer
 
    
-    Private Sub Label_Boot_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub Label_Boot_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Label_Boot.MouseDoubleClick
         If ConnectionExists Then
             ' The displayed text decides the mode: if it matches LastBootTime, the label switches
             ' to the remote clock; otherwise it switches back.
