@@ -410,8 +410,7 @@ Partial Public Class Form1
         notification_label = Place(Of Label)(Me, "notification_label", 590, 82, 210, 16)
 
         ' ---- tabs ----
-        Tabholder1 = Place(Of TabControl)(Me, "Tabholder1", 4, 100, 812, 470)
-        Tabholder1.Multiline = True
+        Tabholder1 = Place(Of TabControl)(Me, "Tabholder1", 4, 100, 872, 470)
         os = Place(Of TabPage)(Tabholder1, "os", 0, 0, 0, 0, "os")
         network = Place(Of TabPage)(Tabholder1, "network", 0, 0, 0, 0, "hardware / network")
         services = Place(Of TabPage)(Tabholder1, "services", 0, 0, 0, 0, "services")
@@ -747,7 +746,7 @@ Partial Public Class Form1
         Controls.Add(StatusBar1)
         MainMenuStrip = MenuStrip1
         AcceptButton = GO_Button
-        ClientSize = New Size(820, 620)
+        ClientSize = New Size(880, 600)
         Name = "Form1"
         Text = "SYNEVEL"
         ResumeLayout(False)

@@ -1,0 +1,24 @@
+#!/usr/bin/env bash
+# Builds SYNEVEL and lays out what it needs from stubs/ on this (non-Windows) machine:
+# - the stand-in Windows programs (stubs/bin), one copy per name, in $SYNEVEL_PROGRAMS (on PATH and
+#   the working folder when started) and the sibling tools beside synevel.exe;
+# - the admin share \\NAME\c$ of each stand-in computer, which MONO_IOMAP=all maps to /NAME/c$;
+# - the LDAP directory (stubs/ldap) on 127.0.0.1:3389.
+set -e
+root=$(cd "$(dirname "$0")/.." && pwd)
+app="$root/src/bin/Debug/net48"
+programs="${SYNEVEL_PROGRAMS:-$app/programs}"
+dotnet build "$root/src/SYNEVEL.vbproj" -nologo -v q
+dotnet build "$root/stubs/bin/StandIn.vbproj" -nologo -v q -o "$root/stubs/bin/bin/out"
+standin="$root/stubs/bin/bin/out/StandIn.exe"
+mkdir -p "$programs"
+while read -r name; do
+  [ -n "$name" ] && install -m 755 "$standin" "$programs/$name"
+done < "$root/stubs/bin/names.txt"
+while read -r name; do
+  [ -n "$name" ] && install -D -m 755 "$standin" "$app/$name"
+done < "$root/stubs/bin/appfiles.txt"
+for data in "${SYNEVEL_STANDINS:-$app/computers}"/*.txt; do
+  mkdir -p "/$(basename "$data" .txt)/c\$/windows/system32"
+done
+bash "$root/stubs/ldap/start-ldap.sh"
