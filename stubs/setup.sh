@@ -6,7 +6,7 @@
 # - the LDAP directory (stubs/ldap) on 127.0.0.1:3389.
 set -e
 root=$(cd "$(dirname "$0")/.." && pwd)
-app="$root/src/bin/Debug/net48"
+app="${SYNEVEL_APP:-$root/src/bin/Debug/net48}"
 programs="${SYNEVEL_PROGRAMS:-$app/programs}"
 dotnet build "$root/src/SYNEVEL.vbproj" -nologo -v q
 dotnet build "$root/stubs/bin/StandIn.vbproj" -nologo -v q -o "$root/stubs/bin/bin/out"

@@ -37,35 +37,34 @@ Public Module Harness
     End Sub
 
     ''' <summary>
-    ''' The stand-in programs go on PATH and into the working folder, as the start command does.
+    ''' The stand-in programs (laid out by tests/run.sh) go on PATH and become the working folder,
+    ''' as the start command does.
     ''' </summary>
     Private Sub StartWindow()
         Dim programs As String = Path.Combine(here, "programs")
-        Directory.CreateDirectory(programs)
-        Dim root As String = Path.GetFullPath(Path.Combine(here, "../../../../.."))
-        For Each name As String In File.ReadAllLines(Path.Combine(root, "stubs/bin/names.txt")).Concat(File.ReadAllLines(Path.Combine(root, "stubs/bin/appfiles.txt")))
-            If name = "" Then Continue For
-            Dim target As String = Path.Combine(If(name.Contains("/"), here, programs), name)
-            Directory.CreateDirectory(Path.GetDirectoryName(target))
-            File.Copy(Path.Combine(here, "StandIn.exe"), target, True)
-            Process.Start("chmod", "755 """ & target & """").WaitForExit()
-        Next
         Environment.SetEnvironmentVariable("PATH", programs & ":" & Environment.GetEnvironmentVariable("PATH"))
         Environment.CurrentDirectory = programs
         uiThread = New Threading.Thread(AddressOf UiLoop)
         uiThread.SetApartmentState(Threading.ApartmentState.STA)
         uiThread.IsBackground = True
         uiThread.Start()
-        shown.WaitOne()
+        If Not shown.WaitOne(120000) OrElse startFailure IsNot Nothing Then Throw New Exception("the main window did not open", startFailure)
     End Sub
 
+    Private startFailure As Exception
+
     Private Sub UiLoop()
-        Main = SYNEVEL.My.MyProject.Forms.Form1
-        Dim watcher As New Timer With {.Interval = 100}
-        AddHandler watcher.Tick, AddressOf AnswerDialogs
-        watcher.Start()
-        AddHandler Main.Shown, Sub() shown.Set()
-        Application.Run(Main)
+        Try
+            Main = SYNEVEL.My.MyProject.Forms.Form1
+            Dim watcher As New Timer With {.Interval = 100}
+            AddHandler watcher.Tick, AddressOf AnswerDialogs
+            watcher.Start()
+            AddHandler Main.Shown, Sub() shown.Set()
+            Application.Run(Main)
+        Catch ex As Exception
+            startFailure = ex
+            shown.Set()
+        End Try
     End Sub
 
     Private Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
