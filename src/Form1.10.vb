@@ -596,6 +596,8 @@ Partial Public Class Form1
         If PC.OSVersionNumeric = 5 Then
             If wmi.RegistryGetDWORDValue(strcomputer, RegistryHive.LocalMachine, "SYSTEM\CurrentControlSet\Control\Terminal Server", "TSEnabled") = 1 Then
                 TSE = 1
+            Else
+                TSE = 0
             End If
 
         ElseIf PC.OSVersionNumeric > 5 Then

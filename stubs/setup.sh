@@ -3,6 +3,7 @@
 # - the stand-in Windows programs (stubs/bin), one copy per name, in $SYNEVEL_PROGRAMS (on PATH and
 #   the working folder when started) and the sibling tools beside synevel.exe;
 # - the admin share \\NAME\c$ of each stand-in computer, which MONO_IOMAP=all maps to /NAME/c$;
+# - the MSINFO key of Mono's machine registry, pointing at the stand-in msinfo32.exe;
 # - the LDAP directory (stubs/ldap) on 127.0.0.1:3389.
 set -e
 root=$(cd "$(dirname "$0")/.." && pwd)
@@ -18,6 +19,19 @@ done < "$root/stubs/bin/names.txt"
 while read -r name; do
   [ -n "$name" ] && install -D -m 755 "$standin" "$app/$name"
 done < "$root/stubs/bin/appfiles.txt"
+# The program looks for its sibling tools in its folder written in lower case, the same folder on
+# Windows: below the repository, a lower-case name (bin/debug) leads to each capitalised one.
+p="$root"
+IFS=/ read -ra parts <<< "${app#"$root"/}"
+for c in "${parts[@]}"; do
+  [ "${c,,}" = "$c" ] || [ -e "$p/${c,,}" ] || ln -s "$c" "$p/${c,,}"
+  p="$p/$c"
+done
+# MSinfo finds msinfo32 through HKLM\SOFTWARE\Microsoft\Shared Tools\MSINFO (Path) of this machine,
+# which Mono keeps under /etc/mono/registry (writable by root).
+msinfo="/etc/mono/registry/LocalMachine/software/microsoft/shared tools/msinfo"
+mkdir -p "$msinfo" 2>/dev/null && printf '<values>\n<value name="Path"\ntype="string">%s</value>\n</values>\n' \
+  "$programs/msinfo32.exe" > "$msinfo/values.xml" || echo "setup: cannot write $msinfo (MSinfo needs it)"
 for data in "${SYNEVEL_STANDINS:-$app/computers}"/*.txt; do
   mkdir -p "/$(basename "$data" .txt)/c\$/windows/system32"
 done
