@@ -36,13 +36,18 @@ Module Program
         If String.IsNullOrEmpty(log) Then log = Path.Combine(Path.GetDirectoryName(exe), "calls.log")
         Dim entry As String = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) &
             vbTab & name & vbTab & text.Replace(vbCr, " ").Replace(vbLf, " ") & vbLf
-        ' Several copies may write at once: retry while another one holds the file.
-        For attempt As Integer = 1 To 50
+        ' Several copies may write at once, and an append is not atomic here: they take turns through
+        ' a lock file (one left by a copy that died is taken over after 5 s).
+        Dim lock As String = log & ".lock"
+        For attempt As Integer = 1 To 500
             Try
-                File.AppendAllText(log, entry)
+                Using turn As New FileStream(lock, FileMode.CreateNew, FileAccess.Write, FileShare.None, 1, FileOptions.DeleteOnClose)
+                    File.AppendAllText(log, entry)
+                End Using
                 Exit For
             Catch ex As IOException
-                Threading.Thread.Sleep(20)
+                If File.GetLastWriteTime(lock) < DateTime.Now.AddSeconds(-5) Then File.Delete(lock)
+                Threading.Thread.Sleep(10)
             End Try
         Next
     End Sub
