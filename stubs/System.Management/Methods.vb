@@ -341,6 +341,12 @@ Namespace System.Management
                     r.Props(If(m = "getstringvalue", "sValue", "uValue")) = v
                 Case "setstringvalue"
                     k.Vals(vn) = If(CStr(a("sValue")), "")
+                    ' Windows reports the SearchList of Tcpip\Parameters as every adapter's suffix search order.
+                    If h = 2 AndAlso Eq(kp.Trim("\"c), "SYSTEM\CurrentControlSet\Services\Tcpip\Parameters") AndAlso Eq(vn, "SearchList") Then
+                        For Each n In OfClass("Win32_NetworkAdapterConfiguration").FindAll(Function(i) True.Equals(i.G("IPEnabled")))
+                            Put(n, "DNSDomainSuffixSearchOrder", CStr(k.Vals(vn)).Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries))
+                        Next
+                    End If
                 Case "setdwordvalue"
                     k.Vals(vn) = U32(If(a("uValue"), 0))
                 Case "enumkey"
