@@ -566,7 +566,7 @@ Partial Public Class Form1
             inParams("Name") = Trim(newname.Text)
             If joindompass.Text <> "" Then
                 inParams("Password") = joindompass.Text
-                inParams("UserName") = If(AltUserCheckBox.Checked, sAltUsername, synevelUser.username)
+                inParams("UserName") = If(AltUserCheckBox.Checked, sAltUsername, My.User.Name)
             End If
             result = CInt(system.InvokeMethod("Rename", inParams, Nothing)("ReturnValue"))
         Next

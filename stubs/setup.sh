@@ -2,7 +2,8 @@
 # Builds SYNEVEL and lays out what it needs from stubs/ on this (non-Windows) machine:
 # - the stand-in Windows programs (stubs/bin), one copy per name, in $SYNEVEL_PROGRAMS (on PATH and
 #   the working folder when started) and the sibling tools beside synevel.exe;
-# - the admin share \\NAME\c$ of each stand-in computer, which MONO_IOMAP=all maps to /NAME/c$;
+# - the admin share \\NAME\c$ of each stand-in computer, which MONO_IOMAP=all maps to /NAME/c$
+#   (\\NAME\C$ to the link /NAME/C$);
 # - the LDAP directory (stubs/ldap) on 127.0.0.1:3389.
 set -e
 root=$(cd "$(dirname "$0")/.." && pwd)
@@ -18,7 +19,12 @@ done < "$root/stubs/bin/names.txt"
 while read -r name; do
   [ -n "$name" ] && install -D -m 755 "$standin" "$app/$name"
 done < "$root/stubs/bin/appfiles.txt"
+# The code looks for remreg.exe, admgmt.exe and perfmonitor.exe in the lower-cased program folder,
+# which Windows takes for the same folder: here it is a link to it.
+lower=$(printf '%s' "$app" | tr '[:upper:]' '[:lower:]')
+[ -d "$lower" ] || { mkdir -p "$(dirname "$lower")" && ln -s "$app" "$lower"; }
 for data in "${SYNEVEL_STANDINS:-$app/computers}"/*.txt; do
   mkdir -p "/$(basename "$data" .txt)/c\$/windows/system32"
+  [ -e "/$(basename "$data" .txt)/C\$" ] || ln -s 'c$' "/$(basename "$data" .txt)/C\$"
 done
 bash "$root/stubs/ldap/start-ldap.sh"
