@@ -2,7 +2,8 @@
 # Builds SYNEVEL and lays out what it needs from stubs/ on this (non-Windows) machine:
 # - the stand-in Windows programs (stubs/bin), one copy per name, in $SYNEVEL_PROGRAMS (on PATH and
 #   the working folder when started) and the sibling tools beside synevel.exe;
-# - the admin share \\NAME\c$ of each stand-in computer, which MONO_IOMAP=all maps to /NAME/c$;
+# - the admin share \\NAME\c$ of each stand-in computer, which MONO_IOMAP=all maps to /NAME/c$
+#   (\\NAME\C$ to the link /NAME/C$);
 # - the MSINFO key of Mono's machine registry, pointing at the stand-in msinfo32.exe;
 # - the LDAP directory (stubs/ldap) on 127.0.0.1:3389.
 set -e
@@ -19,14 +20,10 @@ done < "$root/stubs/bin/names.txt"
 while read -r name; do
   [ -n "$name" ] && install -D -m 755 "$standin" "$app/$name"
 done < "$root/stubs/bin/appfiles.txt"
-# The program looks for its sibling tools in its folder written in lower case, the same folder on
-# Windows: below the repository, a lower-case name (bin/debug) leads to each capitalised one.
-p="$root"
-IFS=/ read -ra parts <<< "${app#"$root"/}"
-for c in "${parts[@]}"; do
-  [ "${c,,}" = "$c" ] || [ -e "$p/${c,,}" ] || ln -s "$c" "$p/${c,,}"
-  p="$p/$c"
-done
+# The code looks for remreg.exe, admgmt.exe and perfmonitor.exe in the lower-cased program folder,
+# which Windows takes for the same folder: here it is a link to it.
+lower=$(printf '%s' "$app" | tr '[:upper:]' '[:lower:]')
+[ -d "$lower" ] || { mkdir -p "$(dirname "$lower")" && ln -s "$app" "$lower"; }
 # MSinfo finds msinfo32 through HKLM\SOFTWARE\Microsoft\Shared Tools\MSINFO (Path) of this machine,
 # which Mono keeps under /etc/mono/registry (writable by root).
 msinfo="/etc/mono/registry/LocalMachine/software/microsoft/shared tools/msinfo"
@@ -34,5 +31,6 @@ mkdir -p "$msinfo" 2>/dev/null && printf '<values>\n<value name="Path"\ntype="st
   "$programs/msinfo32.exe" > "$msinfo/values.xml" || echo "setup: cannot write $msinfo (MSinfo needs it)"
 for data in "${SYNEVEL_STANDINS:-$app/computers}"/*.txt; do
   mkdir -p "/$(basename "$data" .txt)/c\$/windows/system32"
+  [ -e "/$(basename "$data" .txt)/C\$" ] || ln -s 'c$' "/$(basename "$data" .txt)/C\$"
 done
 bash "$root/stubs/ldap/start-ldap.sh"
