@@ -427,7 +427,7 @@ Partial Public Class Form1
         ' for the user's registry connections.
         printerGrid.RowTemplate.DefaultCellStyle.BackColor = Color.GreenYellow
         LocalPrinters(PC.Name)
-        printerGrid.RowTemplate.DefaultCellStyle.BackColor = Color.PaleGoldenrod
+        printerGrid.RowTemplate.DefaultCellStyle = New DataGridViewCellStyle With {.BackColor = Color.PaleGoldenrod}
         ' Without a usable SID there is no HKEY_USERS path to read, so only the WMI list is shown.
         If PC.CurrentUserSID = "error" Or PC.CurrentUserSID = "" Then
             Panel2.Text = "unable to get network printers"
