@@ -194,6 +194,7 @@ Namespace System.Management
                         Run(If(path, s.G("Name") & ".exe"), If(Eq(acct, "LocalSystem"), New String() {"NT AUTHORITY", "SYSTEM", "S-1-5-18"}, Owner(acct, Nothing)))))
                     Put(s, "State", "Running")
                     Put(s, "Started", True)
+                    If Eq(s.G("Name"), "Spooler") Then LoadPrinters()
                 Case "stopservice"
                     If Eq(st, "Stopped") OrElse False.Equals(s.G("AcceptStop")) Then Return 5
                     StopService(s)
@@ -212,6 +213,14 @@ Namespace System.Management
             End Select
             Return 0
         End Function
+
+        ' A starting spooler reads the local printers (Attributes bit 64) from the registry: one
+        ' whose key under Print\Printers is gone is gone from Win32_Printer too.
+        Private Sub LoadPrinters()
+            Dim keys = Reg.Walk("HKLM\SYSTEM\CurrentControlSet\Control\Print\Printers", False)
+            If keys IsNot Nothing Then Items.RemoveAll(Function(i) Eq(i.Cls, "Win32_Printer") AndAlso
+                (Convert.ToInt64(If(i.G("Attributes"), 0)) And 64) <> 0 AndAlso Not keys.Subs.ContainsKey(CStr(i.G("Name"))))
+        End Sub
 
         ' Stops a service; its process ends when no other service runs in it.
         Private Sub StopService(s As Inst)
