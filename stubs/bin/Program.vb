@@ -36,15 +36,24 @@ Module Program
         If String.IsNullOrEmpty(log) Then log = Path.Combine(Path.GetDirectoryName(exe), "calls.log")
         Dim entry As String = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) &
             vbTab & name & vbTab & text.Replace(vbCr, " ").Replace(vbLf, " ") & vbLf
-        ' Several copies may write at once: retry while another one holds the file.
+        ' Several copies may write at once, and the runtime's append is not atomic between
+        ' processes (two copies write at the same end): a lock file, made only where none is, lets
+        ' one copy write at a time. One left by a killed copy is taken over after a second.
+        Dim lockFile As String = log & ".lock"
         For attempt As Integer = 1 To 50
             Try
-                File.AppendAllText(log, entry)
+                Using New FileStream(lockFile, FileMode.CreateNew)
+                End Using
                 Exit For
             Catch ex As IOException
                 Threading.Thread.Sleep(20)
             End Try
         Next
+        Try
+            File.AppendAllText(log, entry)
+        Finally
+            File.Delete(lockFile)
+        End Try
     End Sub
 
     ' cmd with redirected input: each line is recorded and run by /bin/sh until "exit".
