@@ -10,7 +10,6 @@ Public Class AdMessageRenameDeployTests
 
     <Fact>
     Public Sub J10_AdButtonShowsTheLoggedOnUsersAccountAdManagementStartsAdmgmtAndClearEmptiesIt()
-        AdmgmtBesideTheProgram()
         Connect()
         Ui(Sub() Main.adbutton.PerformClick())
         Assert.Equal("aduser", Ui(Function() Find(Of TabControl)("Tabholder1").SelectedTab.Name))
@@ -113,16 +112,4 @@ Public Class AdMessageRenameDeployTests
         Directory.Delete(source, True)
     End Sub
 
-    ''' <summary>
-    ''' The program looks for admgmt.exe in its lower-cased folder, one folder to Windows: here a
-    ''' link, as stubs/setup.sh makes for the start command, which also puts admgmt.exe there.
-    ''' </summary>
-    Private Shared Sub AdmgmtBesideTheProgram()
-        Dim folder As String = Path.GetDirectoryName(GetType(Form1).Assembly.Location)
-        File.Copy(Path.Combine(folder, "StandIn.exe"), Path.Combine(folder, "admgmt.exe"), True)
-        Process.Start("chmod", "755 """ & Path.Combine(folder, "admgmt.exe") & """").WaitForExit()
-        If Directory.Exists(folder.ToLower) Then Exit Sub
-        Directory.CreateDirectory(Path.GetDirectoryName(folder.ToLower))
-        Process.Start("ln", "-s """ & folder & """ """ & folder.ToLower & """").WaitForExit()
-    End Sub
 End Class

@@ -3,20 +3,8 @@
 Public Class RemoteAdminTests
     Private Shared ReadOnly here As String = Path.GetDirectoryName(GetType(RemoteAdminTests).Assembly.Location)
 
-    ''' <summary>
-    ''' The sibling tools go where the program looks for them, its folder in lower case, as the
-    ''' start command lays them out.
-    ''' </summary>
     Public Sub New()
         Reset()
-        For Each tool As String In {"remreg.exe", "admgmt.exe", "perfmonitor.exe"}
-            File.Copy(Path.Combine(here, "programs", tool), Path.Combine(here, tool), True)
-        Next
-        Dim p As String = Path.GetFullPath(Path.Combine(here, "../../../../.."))
-        For Each c As String In here.Substring(p.Length + 1).Split("/"c)
-            If c.ToLower <> c AndAlso Not Directory.Exists(Path.Combine(p, c.ToLower)) Then Process.Start("ln", "-s " & c & " " & Path.Combine(p, c.ToLower)).WaitForExit()
-            p = Path.Combine(p, c)
-        Next
     End Sub
 
     Private Shared Sub Click(ByVal item As Object)
