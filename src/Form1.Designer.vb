@@ -434,7 +434,7 @@ Partial Public Class Form1
         Label_IP = Box(os, "Label_IP", 100, 34, 200)
         LabelOS = Place(Of Label)(os, "LabelOS", 8, 61, 92, 16, "operating system")
         LabelOS.AutoSize = True
-        Label_OS = Box(os, "Label_OS", 100, 58, 300)
+        Label_OS = Box(os, "Label_OS", 110, 58, 290)
         Caption(os, 8, 82, "service pack")
         Label_SP = Box(os, "Label_SP", 100, 82, 200)
         Caption(os, 8, 106, "version")

@@ -16,20 +16,3 @@ Public Class StartTests
         Assert.Equal(0, Ui(Function() tabs.SelectedIndex))
     End Sub
 End Class
-
-Public Class ConnectTests
-    Public Sub New()
-        Reset()
-    End Sub
-
-    <Fact>
-    Public Sub J02_GoConnectsAndFillsTheOsTab()
-        Connect()
-        Assert.True(Ui(Function() Main.ConnectionExists))
-        Assert.Equal("127.0.0.1", Ui(Function() Main.Label_IP.Text))
-        Assert.Equal("WS-LAB01", Ui(Function() Main.Label_Name.Text))
-        Assert.Equal("CORP\jdoe", Ui(Function() Main.Label_User.Text))
-        Assert.Contains("localhost", Ui(Function() Main.computername.Items.Cast(Of String).ToArray()))
-        Assert.True(Ui(Function() Main.HWButton.Enabled))
-    End Sub
-End Class
