@@ -105,7 +105,6 @@ Public Class pc
     End Property
 
     Public Shared Sub Clear()
-        Name = Nothing
         Hostname = "" : IPAddress = "" : OperatingSystem = "" : OSVersion = "" : ServicePack = ""
         SystemDirectory = "" : SystemType = "" : TimeOffsetSecs = 0 : TSEnabled = False
         DomainRole = 0 : DomainName = "" : PhysicalMemory = 0 : lastBoot = ""

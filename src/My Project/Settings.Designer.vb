@@ -101,14 +101,11 @@ Namespace My
             End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("LDAP://localhost:3389/DC=example,DC=local")>
-        Public Property adpath() As String
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("LDAP://localhost:3389/DC=example,DC=local")>
+        Public ReadOnly Property adpath() As String
             Get
                 Return CType(Me("adpath"), String)
             End Get
-            Set
-                Me("adpath") = Value
-            End Set
         End Property
     End Class
 End Namespace
