@@ -72,6 +72,9 @@ Module Program
             End If
             line = Console.ReadLine()
         End While
+        ' On Windows the caller sees cmd's exit as its output ends; Mono notices a child's exit a
+        ' little later. A short sleep holding this output open lets the exit be seen first.
+        Process.Start(New ProcessStartInfo("sleep", "0.3") With {.UseShellExecute = False})
     End Sub
 
     ' lsgrab.exe /c:<computer> /p:"<folder>\" writes <folder>/<computer>.jpg.
