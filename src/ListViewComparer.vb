@@ -13,6 +13,13 @@ Public Class ListViewComparer
         Me.order = order
     End Sub
 
+    ''' <summary>
+    ''' Form1.6.vb imports System.Data.SqlClient, so the SortOrder it passes is that enum.
+    ''' </summary>
+    Public Sub New(ByVal column As Integer, ByVal order As System.Data.SqlClient.SortOrder)
+        Me.New(column, If(order = System.Data.SqlClient.SortOrder.Descending, SortOrder.Descending, SortOrder.Ascending))
+    End Sub
+
     Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
         Dim a As String = CellText(x)
         Dim b As String = CellText(y)

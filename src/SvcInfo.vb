@@ -101,6 +101,14 @@ Public Class SvcInfo
         If result <> 0 Then MsgBox(Form1.WMI_SvcReturnCodeDefinition(result), MsgBoxStyle.Critical, Text)
         Form1.UpdateSelectedService(txtSvcName.Text)
         lblSvcStatus.Text = Form1.Get_ServiceState(txtSvcName.Text)
+        ' The controls a service accepts change with its state (a stopped one accepts none).
+        Dim services As ManagementObjectCollection = Form1.wmi.wmiQuery("SELECT AcceptPause, AcceptStop FROM Win32_Service WHERE Name ='" & txtSvcName.Text.Replace("\", "\\").Replace("'", "\'") & "'")
+        If services IsNot Nothing Then
+            For Each svc As ManagementObject In services
+                CanPause = CBool(svc("AcceptPause"))
+                CanStop = CBool(svc("AcceptStop"))
+            Next
+        End If
         SetButtons()
     End Sub
 

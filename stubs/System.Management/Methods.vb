@@ -194,6 +194,9 @@ Namespace System.Management
                         Run(If(path, s.G("Name") & ".exe"), If(Eq(acct, "LocalSystem"), New String() {"NT AUTHORITY", "SYSTEM", "S-1-5-18"}, Owner(acct, Nothing)))))
                     Put(s, "State", "Running")
                     Put(s, "Started", True)
+                    ' The controls it accepted when it last ran (a stopped one accepts none); stop at least.
+                    Put(s, "AcceptStop", If(s.G("@AcceptStop"), True))
+                    Put(s, "AcceptPause", If(s.G("@AcceptPause"), False))
                 Case "stopservice"
                     If Eq(st, "Stopped") OrElse False.Equals(s.G("AcceptStop")) Then Return 5
                     StopService(s)
@@ -213,9 +216,13 @@ Namespace System.Management
             Return 0
         End Function
 
-        ' Stops a service; its process ends when no other service runs in it.
+        ' Stops a service, which then accepts no controls; its process ends when no other service runs in it.
         Private Sub StopService(s As Inst)
             Dim p = Pid(s)
+            Put(s, "@AcceptStop", s.G("AcceptStop"))
+            Put(s, "@AcceptPause", s.G("AcceptPause"))
+            Put(s, "AcceptStop", False)
+            Put(s, "AcceptPause", False)
             Put(s, "State", "Stopped")
             Put(s, "Started", False)
             Put(s, "ProcessId", 0UI)
