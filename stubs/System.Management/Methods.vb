@@ -195,6 +195,9 @@ Namespace System.Management
                     Put(s, "State", "Running")
                     Put(s, "Started", True)
                     If Eq(s.G("Name"), "Spooler") Then LoadPrinters()
+                    ' The controls it accepted when it last ran (a stopped one accepts none); stop at least.
+                    Put(s, "AcceptStop", If(s.G("@AcceptStop"), True))
+                    Put(s, "AcceptPause", If(s.G("@AcceptPause"), False))
                 Case "stopservice"
                     If Eq(st, "Stopped") OrElse False.Equals(s.G("AcceptStop")) Then Return 5
                     StopService(s)
@@ -222,9 +225,13 @@ Namespace System.Management
                 (Convert.ToInt64(If(i.G("Attributes"), 0)) And 64) <> 0 AndAlso Not keys.Subs.ContainsKey(CStr(i.G("Name"))))
         End Sub
 
-        ' Stops a service; its process ends when no other service runs in it.
+        ' Stops a service, which then accepts no controls; its process ends when no other service runs in it.
         Private Sub StopService(s As Inst)
             Dim p = Pid(s)
+            Put(s, "@AcceptStop", s.G("AcceptStop"))
+            Put(s, "@AcceptPause", s.G("AcceptPause"))
+            Put(s, "AcceptStop", False)
+            Put(s, "AcceptPause", False)
             Put(s, "State", "Stopped")
             Put(s, "Started", False)
             Put(s, "ProcessId", 0UI)
