@@ -6,10 +6,6 @@ Public Class ConnectTests
     End Sub
 
     ' Raises a control's event the way a person's click, double click or hover does.
-    Private Shared Sub Raise(ByVal c As Control, ByVal method As String, Optional ByVal e As EventArgs = Nothing)
-        Ui(Sub() GetType(Control).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, New Object() {If(e, EventArgs.Empty)}))
-    End Sub
-
     Private Shared ReadOnly Twice As New MouseEventArgs(MouseButtons.Left, 2, 5, 5, 0)
 
     Private Shared Function Data(Optional ByVal name As String = "localhost") As String

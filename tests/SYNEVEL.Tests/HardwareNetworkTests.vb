@@ -15,10 +15,6 @@ Public Class HardwareNetworkTests
         File.WriteAllText(Data, change(File.ReadAllText(Data)))
     End Sub
 
-    Private Shared Sub Raise(ByVal c As Control, ByVal method As String, ByVal e As EventArgs)
-        Ui(Sub() c.GetType().GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {e.GetType()}, Nothing).Invoke(c, {e}))
-    End Sub
-
     Private Shared Function Tcpip(ByVal name As String) As String
         Return Main.wmi.RegistryGetStringValue("localhost", Microsoft.Win32.RegistryHive.LocalMachine, "SYSTEM\CurrentControlSet\Services\Tcpip\Parameters", name)
     End Function

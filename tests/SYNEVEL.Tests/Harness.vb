@@ -92,6 +92,14 @@ Public Module Harness
         Return CType(Main.Invoke(getter), T)
     End Function
 
+    ''' <summary>
+    ''' Raises a control's event the way Windows Forms does, through its protected On... method.
+    ''' </summary>
+    Public Sub Raise(ByVal c As Control, ByVal method As String, Optional ByVal e As EventArgs = Nothing)
+        If e Is Nothing Then e = EventArgs.Empty
+        Ui(Sub() c.GetType().GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {e.GetType()}, Nothing).Invoke(c, {e}))
+    End Sub
+
     ''' <summary>A control the window keeps in a private field.</summary>
     Public Function Find(Of T As Control)(ByVal name As String) As T
         Return Ui(Function() CType(Main.Controls.Find(name, True)(0), T))

@@ -41,10 +41,6 @@ Public Class ServicesProcessesTests
     End Function
 
     ' Raises a control's event through its protected On... method.
-    Private Shared Sub Raise(ByVal c As Control, ByVal method As String, ByVal e As EventArgs)
-        Ui(Sub() c.GetType().GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e}))
-    End Sub
-
     ' A property of the matching instances on the stand-in computer.
     Private Shared Function Wmi(ByVal wql As String, ByVal prop As String) As String
         Return Ui(Function() String.Join(",", Main.wmi.wmiQuery(wql).Cast(Of Management.ManagementObject).Select(Function(o) Convert.ToString(o(prop)))))

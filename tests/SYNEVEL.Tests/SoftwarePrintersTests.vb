@@ -12,10 +12,6 @@ Public Class SoftwarePrintersTests
     End Sub
 
     ''' <summary>Raises a control's own event (OnMouseDown, OnKeyDown...) as Windows would.</summary>
-    Private Shared Sub Raise(c As Control, name As String, e As EventArgs)
-        Ui(Sub() GetType(Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, New Object() {e}))
-    End Sub
-
     Private Shared Function Names(list As ListView) As String()
         Return Ui(Function() list.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray())
     End Function
