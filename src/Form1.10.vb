@@ -584,9 +584,10 @@ Partial Public Class Form1
         End Try
     End Sub
     ''' <summary>
-    ''' TSE starts at -1 and only an explicit 0 returns False, so a value that cannot be read counts
-    ''' as enabled. With no connection, or when the query returns Nothing, Exit Function returns
-    ''' False.
+    ''' TSE starts at -1 and only 0 returns False. On version 5 a TSEnabled value other than 1
+    ''' (or one that cannot be read) counts as disabled; on later versions a setting that cannot be
+    ''' read counts as enabled. With no connection, or when the query returns Nothing, Exit Function
+    ''' returns False.
     ''' </summary>
     Private Function TSEnabled(ByVal strcomputer As String) As Boolean
         If Not (ConnectionExists) Then

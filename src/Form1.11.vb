@@ -56,7 +56,6 @@ Partial Public Class Form1
         ' Only whole hours of the console machine's own UTC offset are taken, so any half-hour
         ' part of the offset is dropped. With an offset of +2, a remote 14:30 becomes hour 12.
         iUtcOffsetHours = TimeZone.CurrentTimeZone.GetUtcOffset(DateTime.Now).Hours
-        iHour = iHour - iUtcOffsetHours
         ' The target is the next whole minute. Within the last four seconds it skips one more, so
         ' 10:41:57 gives 10:43 instead of a start time only seconds away.
         If iSecond > 55 Then
@@ -77,11 +76,12 @@ Partial Public Class Form1
             ' leaves the clock unchanged. Example: at 10:41:20 the target is 10:42 and the clock
             ' is set to 10:41:56.
             Try
-                RemoteExec(strComputer, "cmd /c time " & iHour & ":" & (iMinute - 1) & ":56", False)
+                RemoteExec(strComputer, "cmd /c time " & (iHour * 60 + iMinute - 1) \ 60 & ":" & (iHour * 60 + iMinute - 1) Mod 60 & ":56", False)
             Catch ex As Exception
 
             End Try
         End If
+        iHour = (iHour - iUtcOffsetHours + 24) Mod 24
         ' The asterisks fill the date part of a WMI schedule start time, so it matches any day.
         ' Seconds are always 00. Hour 9 and minute 5 give "********0905" followed by
         ' "00.000000-000".

@@ -2,13 +2,13 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
 #Region " Fields "
-    Private swDataTable As DataTable
+    Private swDataTable As New DataTable
     Private swGrid_Name As String
     Private swGrid_version As String
     Private swGrid_Pub As String
     Private swGrid_Date As String
     Private swGrid_Location As String
-    Private swGrid_Uninst As String
+    Private swGrid_Uninst As String = ""
     Private swGrid_UninstSilent As String
     Private swGrid_URL As String
     Private TraceLog As System.IO.StreamWriter
@@ -107,6 +107,7 @@ Partial Public Class Form1
         UserProxy()
         getIE()
         IsScreenSaverRunning()
+        Panel2.Text = "ready"
         refreshShares()
         If Not ConnectionExists Then Cursor = Cursors.Default : Exit Sub
         ShowOS()
@@ -116,7 +117,6 @@ Partial Public Class Form1
         WriteLog(name & " - connected")
         GO_Button.Enabled = True
         Cursor = Cursors.Default
-        Panel2.Text = "ready"
         If My.Settings.hw Then RefreshHardware()
         If My.Settings.nw Then WMINetwork()
         If My.Settings.sv Then RefreshServices()

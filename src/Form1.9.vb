@@ -20,7 +20,7 @@ Partial Public Class Form1
             _totalBytesCopied += file.Length
         Next
         For Each subfolder As System.IO.DirectoryInfo In folder.GetDirectories()
-            CopyFiles(subfolder, rootfolder, subfolder.FullName.Replace(rootfolder, destinationFolder))
+            CopyFiles(subfolder, rootfolder, destinationFolder & "\" & subfolder.Name)
         Next
     End Sub
     ''' <summary>

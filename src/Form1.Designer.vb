@@ -338,7 +338,7 @@ Partial Public Class Form1
         PowerDownToolStripMenuItem = AddMenu(ShutDownMenu.DropDownItems, "PowerDownToolStripMenuItem", "Power Down")
         ForcePowerDownToolStripMenuItem = AddMenu(ShutDownMenu.DropDownItems, "ForcePowerDownToolStripMenuItem", "Force Power Down")
         LogOffMenu = AddMenu(PowerMenu.DropDownItems, "LogOffMenu", "Log Off")
-        ForceLogoffToolStripMenuItem = AddMenu(PowerMenu.DropDownItems, "ForceLogoffToolStripMenuItem", "Force Logoff")
+        ForceLogoffToolStripMenuItem = AddMenu(ShutDownMenu.DropDownItems, "ForceLogoffToolStripMenuItem", "Force Logoff")
         LockMenu = AddMenu(PowerMenu.DropDownItems, "LockMenu", "Lock")
         GroupPolicyMenu = AddMenu(MenuStrip1.Items, "GroupPolicyMenu", "Group Policy")
         GPUpdateToolStripMenuItem = AddMenu(GroupPolicyMenu.DropDownItems, "GPUpdateToolStripMenuItem", "GPUpdate")
@@ -446,6 +446,7 @@ Partial Public Class Form1
         Label_User = Box(os, "Label_User", 100, 154, 200)
         comboUsers = Place(Of ComboBox)(os, "comboUsers", 100, 154, 200, 21)
         comboUsers.Visible = False
+        comboUsers.BringToFront()
         adbutton = Place(Of Button)(os, "adbutton", 305, 153, 60, 22, "AD user")
         ielabel = Place(Of Label)(os, "ielabel", 8, 181, 90, 16, "ie version")
         ie = Box(os, "ie", 100, 178, 200, False)

@@ -102,7 +102,7 @@ Namespace System.Management
                         r.Props(n) = t.G("@" & n)
                     Next
                 Case "win32_scheduledjob.create"
-                    If String.IsNullOrEmpty(a("Command")) OrElse Not Regex.IsMatch(If(CStr(a("StartTime")), ""), "^\*{8}\d{6}\.\d{6}[+-]\d{3}$") Then
+                    If String.IsNullOrEmpty(a("Command")) OrElse Not Regex.IsMatch(If(CStr(a("StartTime")), ""), "^\*{8}([01]\d|2[0-3])[0-5]\d{3}\.\d{6}[+-]\d{3}$") Then
                         rv = 21
                     Else
                         Dim id = CUInt(OfClass("Win32_ScheduledJob").Select(Function(x) Convert.ToInt64(If(x.G("JobId"), 0))).DefaultIfEmpty(0).Max() + 1)

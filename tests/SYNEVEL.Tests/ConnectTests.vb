@@ -247,6 +247,7 @@ Public Class ConnectTests
         File.AppendAllText(Data(), String.Concat(Enumerable.Range(1, 60).Select(Function(i) vbLf & "[Win32_Share]" & vbLf & "Name=S" & i & vbLf & "Path=C:\S" & i & vbLf & "Type:uint32=0" & vbLf)))
         Connect()
         Assert.Equal(49, Shares().Length)
+        Assert.Equal("share limit reached", Ui(Function() Main.Panel2.Text))
     End Sub
 
     <Fact>
@@ -256,6 +257,7 @@ Public Class ConnectTests
         Connect()
         Assert.Equal({"CORP\jdoe", "CORP\asmith"}, Ui(Function() Main.comboUsers.Items.Cast(Of String).ToArray()))
         Assert.True(Ui(Function() Main.comboUsers.Visible And Main.Label_User.BackColor = Color.LightGray))
+        Assert.Same(Main.comboUsers, Ui(Function() Main.comboUsers.Parent.GetChildAtPoint(Main.comboUsers.Location + New Size(5, 5))))
         Raise(Main.Label_User, "OnMouseEnter")
         Assert.Equal("screen saver running", Text(Main.Label_User))
         Raise(Main.Label_User, "OnMouseLeave")

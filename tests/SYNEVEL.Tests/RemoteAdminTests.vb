@@ -221,12 +221,24 @@ Public Class RemoteAdminTests
         Assert.Equal({"SYNEVEL: unable to connect to localhost through WMI"}, Messages)
     End Sub
 
+    ''' <summary>A job for "now" at 23:59:30 on the remote clock: the next minute is past midnight.</summary>
+    <Fact>
+    Public Sub J47_RuleAJobForNowWrapsPastMidnightAndSetsTheRemoteClockToItsOwnTime()
+        Edit("LocalDateTime:datetime=now-37", "LocalDateTime:datetime=20261215235930.000000+000")
+        Connect()
+        Click(Main.LockMenu)
+        Dim hour As Integer = (24 - TimeZone.CurrentTimeZone.GetUtcOffset(Date.Now).Hours) Mod 24
+        Assert.Equal({"********" & hour.ToString("00") & "0000.000000-000"}, Query("SELECT StartTime FROM Win32_ScheduledJob"))
+        Assert.Contains("cmd /c time 23:59:56", Query("SELECT CommandLine FROM Win32_Process"))
+    End Sub
+
     <Fact>
     Public Sub J47_EachPowerMenuSendsItsFlagAndOnlyLogOffKeepsTheForm()
         Dim log As String = Path.Combine(here, "synevel.log")
         Dim items As Object() = {Main.TurnOffToolStripMenuItem, Main.RestartToolStripMenuItem, Main.LogOffMenu, Main.ForceLogoffToolStripMenuItem,
                                  Main.ForceRebootToolStripMenuItem, Main.PowerDownToolStripMenuItem, Main.ForcePowerDownToolStripMenuItem}
         Dim flags As Integer() = {1, 2, 0, 4, 6, 8, 12}
+        Assert.DoesNotContain(items, Function(m) Ui(Function() m.Enabled And m.OwnerItem.Enabled))
         For i As Integer = 0 To 6
             Reset()
             Connect()

@@ -121,6 +121,21 @@ Public Class SoftwarePrintersTests
         Ui(Sub() Application.OpenForms.OfType(Of SwInfo).ToList().ForEach(Sub(f) f.Close()))
     End Sub
 
+    ''' <summary>A window as it starts: nothing read and no row selected yet.</summary>
+    <Fact>
+    Public Sub J29_J30_RuleShowUpdatesAndPropertiesBeforeAnySoftwareWasRead()
+        Connect()
+        Ui(Sub()
+               Using fresh As New Form1
+                   fresh.ShowUpdates.Checked = True
+                   fresh.mnuSwProps.PerformClick()
+                   Assert.Empty(fresh.swListView.Items)
+               End Using
+           End Sub)
+        Assert.Equal("", Ui(Function() OpenSwInfo().swuninstall.Text))
+        Ui(Sub() OpenSwInfo().Close())
+    End Sub
+
     <Fact>
     Public Sub J30_OnlyMsiUninstallStringsAreRewrittenAndNoStringMeansNoUninstall()
         LoadSoftware()
