@@ -75,8 +75,9 @@ Partial Public Class Form1
             ' starts about four seconds later. This only happens below second 45, and a failure
             ' leaves the clock unchanged. Example: at 10:41:20 the target is 10:42 and the clock
             ' is set to 10:41:56.
+            Dim iClock As Integer = iHour * 60 + iMinute - 1
             Try
-                RemoteExec(strComputer, "cmd /c time " & (iHour * 60 + iMinute - 1) \ 60 & ":" & (iHour * 60 + iMinute - 1) Mod 60 & ":56", False)
+                RemoteExec(strComputer, "cmd /c time " & iClock \ 60 & ":" & iClock Mod 60 & ":56", False)
             Catch ex As Exception
 
             End Try

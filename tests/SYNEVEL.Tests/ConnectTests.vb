@@ -101,29 +101,21 @@ Public Class ConnectTests
 
     <Fact>
     Public Sub J05_AlternativeCredentialsConnectAndClearStripsTheComputerName()
-        Try
-            Ui(Sub()
-                   Main.SettingAltPass.Text = "wrong"
-                   Main.AltUserCheckBox.Checked = True
-                   Main.altusername_TextBox.Text = "admin"
-               End Sub)
-            Connect()
-            Assert.Equal({"SYNEVEL: unable to connect to localhost through WMI"}, Messages)
-            Assert.Equal("localhost\admin", Text(Main.altusername_TextBox))
-            Ui(Sub() Main.SettingAltPass.Text = "Secret1")
-            Connect()
-            Assert.True(Ui(Function() Main.ConnectionExists))
-            Assert.Equal("CORP\jdoe", Text(Main.Label_User))
-            Ui(Sub() Main.ButtonClear.PerformClick())
-            Assert.Equal("admin", Text(Main.altusername_TextBox))
-            WaitUntil(Function() Calls().Contains("net use \\localhost\ipc$ /delete /y"))
-        Finally
-            Ui(Sub()
-                   Main.AltUserCheckBox.Checked = False
-                   Main.SettingAltPass.Text = ""
-                   Main.altusername_TextBox.Text = ""
-               End Sub)
-        End Try
+        Ui(Sub()
+               Main.SettingAltPass.Text = "wrong"
+               Main.AltUserCheckBox.Checked = True
+               Main.altusername_TextBox.Text = "admin"
+           End Sub)
+        Connect()
+        Assert.Equal({"SYNEVEL: unable to connect to localhost through WMI"}, Messages)
+        Assert.Equal("localhost\admin", Text(Main.altusername_TextBox))
+        Ui(Sub() Main.SettingAltPass.Text = "Secret1")
+        Connect()
+        Assert.True(Ui(Function() Main.ConnectionExists))
+        Assert.Equal("CORP\jdoe", Text(Main.Label_User))
+        Ui(Sub() Main.ButtonClear.PerformClick())
+        Assert.Equal("admin", Text(Main.altusername_TextBox))
+        WaitUntil(Function() Calls().Contains("net use \\localhost\ipc$ /delete /y"))
     End Sub
 
     <Fact>

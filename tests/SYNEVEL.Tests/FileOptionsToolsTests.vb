@@ -85,27 +85,19 @@ Public Class FileOptionsToolsTests
 
     <Fact>
     Public Sub J48_ClearEmptiesTheFormAndStripsThisComputerFromTheAlternativeUser()
-        Try
-            Ui(Sub()
-                   Main.AltUserCheckBox.Checked = True
-                   Main.altusername_TextBox.Text = "admin"
-                   Main.SettingAltPass.Text = "Secret1"
-               End Sub)
-            Connect()
-            Assert.Equal("localhost\admin", Ui(Function() Main.altusername_TextBox.Text))
-            Ui(Sub() Main.ButtonClear.PerformClick())
-            Assert.Equal({"admin", "", "", "False"}, Ui(Function() {Main.altusername_TextBox.Text, Main.computername.Text, Main.Label_Name.Text, CStr(Main.ConnectionExists)}))
-            Ui(Sub() Main.altusername_TextBox.Text = "CORP\admin")
-            Connect()
-            Ui(Sub() Main.ClearToolStripMenuItem.PerformClick())
-            Assert.Equal({"CORP\admin", "", ""}, Ui(Function() {Main.altusername_TextBox.Text, Main.computername.Text, Main.Label_Name.Text}))
-        Finally
-            Ui(Sub()
-                   Main.AltUserCheckBox.Checked = False
-                   Main.altusername_TextBox.Text = ""
-                   Main.SettingAltPass.Text = ""
-               End Sub)
-        End Try
+        Ui(Sub()
+               Main.AltUserCheckBox.Checked = True
+               Main.altusername_TextBox.Text = "admin"
+               Main.SettingAltPass.Text = "Secret1"
+           End Sub)
+        Connect()
+        Assert.Equal("localhost\admin", Ui(Function() Main.altusername_TextBox.Text))
+        Ui(Sub() Main.ButtonClear.PerformClick())
+        Assert.Equal({"admin", "", "", "False"}, Ui(Function() {Main.altusername_TextBox.Text, Main.computername.Text, Main.Label_Name.Text, CStr(Main.ConnectionExists)}))
+        Ui(Sub() Main.altusername_TextBox.Text = "CORP\admin")
+        Connect()
+        Ui(Sub() Main.ClearToolStripMenuItem.PerformClick())
+        Assert.Equal({"CORP\admin", "", ""}, Ui(Function() {Main.altusername_TextBox.Text, Main.computername.Text, Main.Label_Name.Text}))
     End Sub
 
     <Fact>

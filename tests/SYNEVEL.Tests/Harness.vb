@@ -33,7 +33,12 @@ Public Module Harness
         Messages.Clear()
         Replies.Clear()
         OnDialog = Nothing
-        Ui(Sub() If Main.ConnectionExists Then Main.ClearBoxes())
+        Ui(Sub()
+               If Main.ConnectionExists Then Main.ClearBoxes()
+               Main.AltUserCheckBox.Checked = False
+               Main.altusername_TextBox.Text = ""
+               Main.SettingAltPass.Text = ""
+           End Sub)
     End Sub
 
     ''' <summary>
