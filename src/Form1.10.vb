@@ -385,7 +385,7 @@ Partial Public Class Form1
         ' The ping uses a 500 ms timeout. Any exception, such as a name that cannot be resolved,
         ' counts as not pingable.
         Try
-            If My.Computer.Network.Ping(PC.Name, 500) = True Then
+            If My.Computer.Network.Ping(computer, 500) = True Then
                 Return True
             Else
                 Return False
@@ -506,6 +506,7 @@ Partial Public Class Form1
                 Return "error"
             End Try
             loggedonsid = regUsers.GetSubKeyNames
+            regUsers.Close()
         Else
             loggedonsid = wmi.RegistryEnumKeys(PC.Name, RegistryHive.Users, "")
         End If
@@ -671,7 +672,7 @@ Partial Public Class Form1
         ' Screen mode 2 is full screen.
         objWrite.WriteLine("screen mode id:i:2")
         objWrite.WriteLine("redirectprinters:i:0")
-        objWrite.WriteLine("authentication level:i:0")
+        objWrite.WriteLine("authentication level:i:2")
         objWrite.WriteLine("prompt for credentials:i:0")
         objWrite.WriteLine("negotiate security layer:i:1")
         objWrite.WriteLine("disable wallpaper:i:1")
@@ -680,7 +681,7 @@ Partial Public Class Form1
         objWrite.WriteLine("audiomode:i:2")
         objWrite.WriteLine("full address:s:" & PC.Name)
         objWrite.WriteLine("username:s:" & synevelUser.username)
-        objWrite.WriteLine("domain: s:" & PC.DomainName)
+        objWrite.WriteLine("domain:s:" & PC.DomainName)
         objWrite.WriteLine("connect to console:i:1")
         objWrite.Close()
     End Sub

@@ -301,6 +301,8 @@ Partial Public Class Form1
         End Select
     End Sub
     Protected Friend Sub LostConnection()
+        ' A worker thread hands the call to the form's own thread.
+        If InvokeRequired Then Invoke(New MethodInvoker(AddressOf LostConnection)) : Exit Sub
         ' The flag makes the message and reset happen once per lost connection. Later calls only
         ' clear the notification.
         If bLostConnection = False Then
@@ -591,6 +593,8 @@ Partial Public Class Form1
         writer.AutoFlush = True
         Dim output As IO.StreamReader = pProcess.StandardOutput
         Dim errors As IO.StreamReader = pProcess.StandardError
+        ' The error output is read alongside, so a full error pipe cannot stop cmd.
+        Dim errorText As Threading.Tasks.Task(Of String) = errors.ReadToEndAsync()
         ' "exit" follows the command so cmd ends and EndOfStream can become true.
         writer.Write(Command_txt & Environment.NewLine)
         writer.Write("exit" & Environment.NewLine)
@@ -605,11 +609,12 @@ Partial Public Class Form1
                 testbox.Refresh()
             End If
         End While
-        ' Once output has ended, cmd is killed if it is still alive, so ExitTime and ExitCode can
-        ' be read.
+        ' Once output has ended, cmd is killed if it is still alive and waited for, so ExitTime and
+        ' ExitCode can be read.
         If Not pProcess.HasExited Then
             pProcess.Kill()
         End If
+        pProcess.WaitForExit()
         Dim time As String
         time = pProcess.ExitTime
         Dim exitCode As Integer = pProcess.ExitCode
@@ -641,6 +646,8 @@ Partial Public Class Form1
         Dim Sin As System.IO.StreamWriter = Pro.StandardInput
         Dim Sou As System.IO.StreamReader = Pro.StandardOutput
         Dim Ser As System.IO.StreamReader = Pro.StandardError
+        ' The error output is read alongside, so a full error pipe cannot stop cmd.
+        Dim errorText As Threading.Tasks.Task(Of String) = Ser.ReadToEndAsync()
         'Enables Auto Flush so That Input Written To Stream Should Be Automatically Pased To Cmd.exe 
         Sin.AutoFlush = True
 
@@ -654,6 +661,7 @@ Partial Public Class Form1
         If Pro.HasExited = False Then
             Pro.Kill()
         End If
+        Pro.WaitForExit()
         MessageBox.Show("command window closed at: " & Pro.ExitTime & "." & Environment.NewLine & _
                         "Exit Code: " & Pro.ExitCode)
 

@@ -100,7 +100,7 @@ Partial Public Class Form1
 
     ''' <summary>
     ''' Reads logs on the machine running the tool, not pc.Name. The display name match is
-    ''' case-sensitive, and an empty string is returned when no log matches.
+    ''' case-sensitive, and an empty string is returned when no log matches or it holds no entry.
     ''' </summary>
     Public Function LastLogEntry(Optional ByVal LogName As String = "Application") As String
 
@@ -113,7 +113,7 @@ Partial Public Class Form1
             End If
 
         Next
-        If Not ev Is Nothing Then
+        If Not ev Is Nothing AndAlso ev.Entries.Count > 0 Then
             ' Entries runs oldest first, so the last index holds the newest entry.
             Return ev.Entries(ev.Entries.Count - 1).Message
         Else

@@ -211,7 +211,7 @@ Partial Public Class Form1
                 If startTime Is Nothing Then Return 0
             Else
                 Dim parts As String() = time.Split(":"c)
-                startTime = "********" & ((CInt(parts(0)) Mod 24 + 24) Mod 24).ToString("00") & CInt(parts(1)).ToString("00") & "00.000000-000"
+                startTime = "********" & CInt(parts(0)).ToString("00") & CInt(parts(1)).ToString("00") & "00.000000-000"
             End If
             Dim jobClass As New ManagementClass(wmiConnection.wmiScope, New ManagementPath("Win32_ScheduledJob"), Nothing)
             Dim inParams As ManagementBaseObject = jobClass.GetMethodParameters("Create")

@@ -53,8 +53,9 @@ Partial Public Class Form1
         LabelBoot.Text = "last boot"
         ToolTip2.SetToolTip(Label_Boot, "Time of the last system startup.")
         Label_Boot.BackColor = SystemColors.Window
-        ' Assigning Nothing to the WithEvents field detaches the Tick handler, so the clock label
-        ' no longer updates.
+        ' The clock timer is disposed, which stops it, and assigning Nothing to the WithEvents
+        ' field detaches the Tick handler, so the clock label no longer updates.
+        If RemoteSystemTimer IsNot Nothing Then RemoteSystemTimer.Dispose()
         RemoteSystemTimer = Nothing
         button_clock.Enabled = False
         ie.Text = String.Empty
@@ -92,11 +93,12 @@ Partial Public Class Form1
     ''' <summary>
     ''' Runs on the worker thread. Each query has its own Try, so one failing class doesn't stop the
     ''' rest. A Nothing collection is treated as a lost connection and ends all remaining queries.
+    ''' The status text is set through Invoke, on the thread that owns the form.
     ''' </summary>
     Private Sub GetHardware(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
         Dim moc As ManagementObjectCollection = wmi.wmiQuery("SELECT Manufacturer,Model FROM Win32_ComputerSystem")
         If moc Is Nothing Then Me.LostConnection() : Exit Sub
-        Panel2.Text = "getting make and model..."
+        Invoke(Sub() Panel2.Text = "getting make and model...")
         Try
             For Each mo As ManagementObject In moc
                 PC.Manufacturer = Trim(CType(mo.Item("Manufacturer"), String))
@@ -105,7 +107,7 @@ Partial Public Class Form1
         Catch ex As Exception
         End Try
         Try
-            Panel2.Text = "getting cpu information..."
+            Invoke(Sub() Panel2.Text = "getting cpu information...")
             moc = wmi.wmiQuery("SELECT Name FROM Win32_Processor")
             If moc Is Nothing Then Me.LostConnection() : Exit Sub
             For Each mo As ManagementObject In moc
@@ -116,7 +118,7 @@ Partial Public Class Form1
         Catch
         End Try
 
-        Panel2.Text = "getting drive information..."
+        Invoke(Sub() Panel2.Text = "getting drive information...")
         Dim logicaldriveTable As New DataTable
         logicaldriveTable.Columns.Add(New DataColumn("Name", GetType(String)))
         logicaldriveTable.Columns.Add(New DataColumn("Size", GetType(Double)))
@@ -140,7 +142,7 @@ Partial Public Class Form1
         End Try
 
         Try
-            Panel2.Text = "getting make, model and serial..."
+            Invoke(Sub() Panel2.Text = "getting make, model and serial...")
             moc = wmi.wmiQuery("SELECT SerialNumber FROM Win32_BaseBoard")
             If moc Is Nothing Then Me.LostConnection() : Exit Sub
             For Each mo As ManagementObject In moc
@@ -150,7 +152,7 @@ Partial Public Class Form1
         End Try
 
         Try
-            Panel2.Text = "getting enclosure type..."
+            Invoke(Sub() Panel2.Text = "getting enclosure type...")
             moc = wmi.wmiQuery("SELECT SerialNumber,ChassisTypes FROM Win32_SystemEnclosure")
             If moc Is Nothing Then Me.LostConnection() : Exit Sub
             For Each mo As ManagementObject In moc
@@ -200,6 +202,7 @@ Partial Public Class Form1
 
     Private Sub UpdateHWInfo(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
         Try
+            If e.Error IsNot Nothing Then Throw e.Error
             ' InStr returns a position, and any nonzero value counts as True. Any manufacturer
             ' containing "dell" in any case is shown as "Dell".
             If InStr(PC.Manufacturer.ToLower, "dell") Then
@@ -232,7 +235,7 @@ Partial Public Class Form1
             ' Setting the index raises SelectedIndexChanged, which draws the bar for the first
             ' drive. Combo items and LogicalDrives rows must share the same order, because both
             ' handlers look rows up by SelectedIndex.
-            hdCombo.SelectedIndex = 0
+            If hdCombo.Items.Count > 0 Then hdCombo.SelectedIndex = 0
             ' The highlight hints that more than one drive can be chosen.
             If hdCombo.Items.Count > 1 Then hdCombo.BackColor = Color.PaleGoldenrod
             chassis.Text = PC.ChassisType
@@ -244,6 +247,8 @@ Partial Public Class Form1
             HWButton.Enabled = True
 
         Catch ex As Exception
+            Panel2.Text = "error getting hardware information: " & ex.Message
+            HWButton.Enabled = ConnectionExists
         End Try
     End Sub
 
@@ -277,8 +282,11 @@ Partial Public Class Form1
         ' the gradient spans the full width, a fuller bar shows more of the end colour.
         gPath.AddRectangle(New Rectangle(0, 0, PicBox.Width / 100 * FillPercent, PicBox.Height))
         gfxA.FillPath(grad, gPath)
+        If PicBox.Image IsNot Nothing Then PicBox.Image.Dispose()
         PicBox.Image = background
         gfxA.Dispose()
+        grad.Dispose()
+        gPath.Dispose()
     End Sub
 
     Private Sub PicBox_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PicBox.MouseEnter
@@ -334,7 +342,7 @@ Partial Public Class Form1
                     Try
                         ' If NumberOfCores can't be read, the remote machine's registry is opened
                         ' and the subkeys under this path are counted instead.
-                        If ms.Item("NumberOfCores") > 1 Then cores = ms.Item("NumberOfCores")
+                        If ms.Item("NumberOfCores") > 0 Then cores = ms.Item("NumberOfCores")
                     Catch ex As Exception
                         Dim regPath As String = "HARDWARE\DESCRIPTION\System\CentralProcessor"
                         cores = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, PC.Name).OpenSubKey(regPath).GetSubKeyNames.Length
@@ -354,7 +362,8 @@ Partial Public Class Form1
             ' Set after Show so it replaces the default placement: 20 px right of and 10 px above
             ' the main form.
             sForm.Location = New Point(Me.Location.X + 20, Me.Location.Y - 10)
-        Catch
+        Catch ex As Exception
+            MsgBox("An error occurred: " & ex.Message)
         Finally
             ' Finally restores the cursor on the early Exit Sub too.
             Me.Cursor = Cursors.Default

@@ -88,7 +88,7 @@ Partial Public Class Form1
             fmInfo.Label2.Text = strSlot2
             ' The height is one 12-pixel row per pair plus a 15-pixel margin. Four modules give 15
             ' + 2 * 12 = 39.
-            fmInfo.Panel1.Height = 15 + (counter / 2 * 12)
+            fmInfo.Panel1.Height = 15 + (counter \ 2) * 12
             ' An odd count adds another 12 pixels for the unpaired module.
             If counter Mod 2 <> 0 Then
                 fmInfo.Panel1.Height += 12
@@ -103,7 +103,8 @@ Partial Public Class Form1
             ' Set after Show, so the window ends up 20 pixels right of and 10 pixels above this
             ' form, whatever start position Show used.
             fmInfo.Location = New Point(Location.X + 20, Location.Y - 10)
-        Catch
+        Catch ex As Exception
+            MsgBox("An error occurred: " & ex.Message)
         Finally
             ' Also runs after the early Return above, so the cursor is restored on every path.
             Me.Cursor = Cursors.Default
@@ -239,7 +240,7 @@ Partial Public Class Form1
             Case 8
                 strType = "Fast-paged"
             Case 16
-                strType = "Fast-paged"
+                strType = "Static column"
             Case 32
                 strType = "Pseudo-static"
             Case 64
@@ -297,6 +298,7 @@ Partial Public Class Form1
             For Each objItem In objItems
                 Dim strName As String = objItem("Name")
                 strDisplay = strName & vbNewLine
+                strHResolution = "" : strVResolution = "" : strBits = "" : strRefreshRate = ""
                 If objItem("CurrentHorizontalResolution") <> Nothing Then
                     strHResolution = "H Res: " & objItem("CurrentHorizontalResolution").ToString & vbNewLine
                 End If
@@ -325,7 +327,8 @@ Partial Public Class Form1
             fmInfo.Info_TextBox.SelectionLength = 0
             fmInfo.Show()
             fmInfo.Location = New Point(Location.X + 20, Location.Y - 10)
-        Catch
+        Catch ex As Exception
+            MsgBox("An error occurred: " & ex.Message)
         End Try
     End Sub
 
@@ -349,10 +352,11 @@ Partial Public Class Form1
         Dim strName As String = ""
         Dim strManufacturer As String = ""
 
-        ' Each pass overwrites both strings, so only the last device returned is shown.
+        ' Each device adds its name and manufacturer to the output.
         For Each objItem In objItems
             strName = objItem("Name") & vbNewLine
             strManufacturer = objItem("Manufacturer") & vbNewLine
+            strOutput &= "Name: " & strName & vbNewLine & "Manufacturer: " & strManufacturer & vbNewLine
         Next
 
         ' An empty result leaves both strings empty, so a message box is shown instead of the info
@@ -366,8 +370,7 @@ Partial Public Class Form1
         fmInfo.Text = pc.Name.ToUpper & " - Sound Device"
         fmInfo.Label1.Text = "Sound Device Information"
         fmInfo.Label2.Text = String.Empty
-        fmInfo.Info_TextBox.Text = "Name: " & strName & vbNewLine & _
-                                    "Manufacturer: " & strManufacturer
+        fmInfo.Info_TextBox.Text = strOutput
         fmInfo.Info_TextBox.SelectionStart = 0
         fmInfo.Info_TextBox.SelectionLength = 0
         fmInfo.Show()
@@ -458,9 +461,9 @@ Partial Public Class Form1
 
         'mac address not found so clear any network properties. occurs at timer when pc is off. 
         If String.IsNullOrEmpty(strMacAddress) Then
-            ' Only the MAC is reset here. The other PC network properties keep their earlier
-            ' values, and the completed handler still displays them.
-            PC.MacAddress = ""
+            PC.MacAddress = "" : PC.NetworkAdaptorID = "" : PC.SubnetMask = "" : PC.DefaultGateway = ""
+            PC.IsDHCP = False : PC.DHCPServer = "" : PC.DNSServers = New ArrayList
+            PC.DNSDomainSuffixSearchOrder = New ArrayList : PC.PrimaryDNSSuffix = ""
             Exit Sub
         End If
 
@@ -487,6 +490,7 @@ Partial Public Class Form1
                 End If
             Next
         Catch ex As ManagementException
+            PC.NetworkAdaptorID = ""
         End Try
 
         'get rest of network info
@@ -603,6 +607,7 @@ Partial Public Class Form1
         networkupdate.Enabled = True
         nw_Wait_Panel.Visible = False
         Panel2.Text = "ready"
+        If e.Error IsNot Nothing Then MsgBox("An error occurred: " & e.Error.Message)
     End Sub
 
     Private Sub networkupdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles networkupdate.Click

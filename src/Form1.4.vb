@@ -59,9 +59,9 @@ Partial Public Class Form1
                 ' The array is the whole new search order and replaces the adapter's current list.
                 dns("DNSServerSearchOrder") = strIpAddresses
                 out = MO.InvokeMethod("SetDNSServerSearchOrder", dns, Nothing)
-                ' WMI returns 0 for success; any other code shows one message per adapter that
-                ' failed.
-                If out.Properties("ReturnValue").Value <> 0 Then
+                ' WMI returns 0 for success and 1 for success with a reboot required; any other
+                ' code shows one message per adapter that failed.
+                If out.Properties("ReturnValue").Value > 1 Then
                     MsgBox("Error setting DNS Servers")
                 End If
             Next
@@ -110,7 +110,7 @@ Partial Public Class Form1
                 dhcp = MO.GetMethodParameters("EnableDHCP")
                 ' EnableDHCP takes no input parameters, so Nothing is passed.
                 out = MO.InvokeMethod("EnableDHCP", Nothing, Nothing)
-                If out.Properties("ReturnValue").Value <> 0 Then
+                If out.Properties("ReturnValue").Value > 1 Then
                     MsgBox("Error setting DHCP configuration")
                 End If
             Next
@@ -172,20 +172,20 @@ Partial Public Class Form1
                         sta("SubnetMask") = New String() {subnet.Text}
                         Out = MO.InvokeMethod("EnableStatic", sta, Nothing)
 
-                        If Out.Properties("ReturnValue").Value <> 0 Then
+                        If Out.Properties("ReturnValue").Value > 1 Then
                             MsgBox("Error setting DHCP configuration")
                         End If
                     End If
                 Next
             Next
         Catch ex As Exception
+            MsgBox("An error occurred: " & ex.Message)
         End Try
     End Sub
 
     ''' <summary>
     ''' The script uses "." as the computer, so it runs against the machine it sits on. It applies
-    ''' the address, mask and gateway to every IP-enabled adapter there, not only the one whose MAC
-    ''' address is loaded.
+    ''' the address, mask and gateway to the IP-enabled adapter whose MAC address is loaded.
     ''' </summary>
     Private Sub CreateStaticScript()
         ' creates an IP script and places c:\static.vbs on the workstation
@@ -198,7 +198,7 @@ Partial Public Class Form1
         SCRIPT.WriteLine("on error resume next")
         SCRIPT.WriteLine("strComputer = " & Chr(34) & "." & Chr(34))
         SCRIPT.WriteLine("Set objWMIService = GetObject(" & Chr(34) & "winmgmts:\\" & Chr(34) & " & strcomputer & " & Chr(34) & "\root\cimv2" & Chr(34) & ")")
-        SCRIPT.WriteLine("Set colNetAdapters = objWMIService.ExecQuery(" & Chr(34) & "Select * from Win32_NetworkAdapterConfiguration where IPEnabled=TRUE" & Chr(34) & ")")
+        SCRIPT.WriteLine("Set colNetAdapters = objWMIService.ExecQuery(" & Chr(34) & "Select * from Win32_NetworkAdapterConfiguration where IPEnabled=TRUE AND MACAddress='" & pc.MacAddress & "'" & Chr(34) & ")")
         ' Each quote in the text is doubled, so a quote typed in the box stays inside the VBScript
         ' string literal.
         SCRIPT.WriteLine("strIPAddress = Array(" & Chr(34) & Replace(ipaddress.Text, Chr(34), Chr(34) & Chr(34)) & Chr(34) & ")")
@@ -561,7 +561,7 @@ Partial Public Class Form1
             colsvc = wmi.wmiQuery("SELECT name FROM Win32_Service Where Name ='" & Replace(Replace(servicename, "\", "\\"), "'", "\'") & "'")
             If colsvc Is Nothing Then
                 LostConnection()
-                Exit Function
+                Return -1
             End If
             For Each svc In colsvc
                 service = svc.InvokeMethod(sMethod, Nothing, Nothing)

@@ -119,7 +119,7 @@ Partial Public Class Form1
             result = CInt(outparams("ReturnValue").Value)
         Catch ex As Exception
             If ex.Message.ToLower.Trim = "not found" OrElse ex.GetHashCode = 41149443 Then
-                result = "ServiceNotFound"
+                result = -1
             Else
                 Throw ex
             End If
@@ -192,9 +192,10 @@ Partial Public Class Form1
     Private Sub ServiceControlStopService(ByVal SComputer As String, ByVal servicename As String)
         Try
             'Create a service Reference
-            Dim svcSvc As New ServiceProcess.ServiceController(servicename, SComputer)
-            svcSvc.Stop()
-            svcSvc.WaitForStatus(ServiceProcess.ServiceControllerStatus.Stopped)
+            Using svcSvc As New ServiceProcess.ServiceController(servicename, SComputer)
+                svcSvc.Stop()
+                svcSvc.WaitForStatus(ServiceProcess.ServiceControllerStatus.Stopped)
+            End Using
         Catch ex As Exception
             MsgBox(Err.Description & vbCrLf & "error code: " & Err.Number)
         End Try
@@ -203,10 +204,11 @@ Partial Public Class Form1
     Private Sub ServiceControlStartService(ByVal SComputer As String, ByVal servicename As String)
         Try
             'Create a service Reference
-            Dim svcSvc As New ServiceProcess.ServiceController(servicename, SComputer)
-            svcSvc.Start()
+            Using svcSvc As New ServiceProcess.ServiceController(servicename, SComputer)
+                svcSvc.Start()
 
-            svcSvc.WaitForStatus(ServiceProcess.ServiceControllerStatus.Running)
+                svcSvc.WaitForStatus(ServiceProcess.ServiceControllerStatus.Running)
+            End Using
         Catch ex As Exception
             MsgBox(Err.Description & vbCrLf & "error code: " & Err.Number)
         End Try
@@ -227,6 +229,8 @@ Partial Public Class Form1
             svcSvc.WaitForStatus(ServiceProcess.ServiceControllerStatus.Running)
         Catch ex As Exception
             MsgBox(Err.Description & vbCrLf & "error code: " & Err.Number)
+        Finally
+            svcSvc.Dispose()
         End Try
     End Sub
 
@@ -305,9 +309,9 @@ Partial Public Class Form1
 
     Private Sub ChangeServiceStartmode_SC(ByVal ServiceName As String, ByVal strStartMode As String)
         Try
-            ' sc requires the space after "start=". The service name is inserted as is, without
-            ' quoting.
-            Dim ChangeServiceStartmodeCommand As String = "SC \\" & pc.Name & " config " & ServiceName & " start= " & strStartMode
+            ' sc requires the space after "start=". The service name is quoted, so a name with
+            ' spaces stays one argument.
+            Dim ChangeServiceStartmodeCommand As String = "SC \\" & pc.Name & " config """ & ServiceName & """ start= " & strStartMode
             ' Waiting for sc to exit lets UpdateSelectedService read the new start mode rather
             ' than the old one.
             Shell(ChangeServiceStartmodeCommand, AppWinStyle.Hide, True)

@@ -254,6 +254,7 @@ Partial Public Class Form1
         proc_wait_panel.Visible = False
         Panel2.Text = "ready"
         ProcessRefresh.Enabled = True
+        If e.Error IsNot Nothing Then MsgBox("An error occurred: " & e.Error.Message)
     End Sub
 
     ''' <summary>
@@ -285,7 +286,7 @@ Partial Public Class Form1
             Exit Sub
         End If
 
-        Dim WorkingSize As Integer
+        Dim WorkingSize As Long
 
         'Process WMI objects and write data to processes datagrid
         For Each P In objProcectCollection
@@ -293,12 +294,11 @@ Partial Public Class Form1
             With rowProc
                 .Item("Name") = CType(P("Name"), String)
                 .Item("ID") = CType(P("ProcessID"), Integer)
-                ' WorkingSetSize arrives in bytes and is shown in KB, so 4,194,304 becomes 4096. A
-                ' byte count above Integer.MaxValue cannot convert to Integer, so it lands in the
-                ' Catch and the row shows 0.
+                ' WorkingSetSize arrives in bytes and is shown in KB, so 4,194,304 becomes 4096. The
+                ' byte count is read as a Long, so a working set above 2 GB still converts.
                 Try
-                    WorkingSize = CType(P("WorkingSetSize"), Integer)
-                    .Item("WorkingSetSize") = CType(P("WorkingSetSize"), Integer) / 1024
+                    WorkingSize = CType(P("WorkingSetSize"), Long)
+                    .Item("WorkingSetSize") = CType(P("WorkingSetSize"), Long) / 1024
                 Catch ex As Exception
                     .Item("WorkingSetSize") = 0
                 End Try
@@ -435,6 +435,7 @@ Partial Public Class Form1
                 Return False
             End If
         Catch ex As Exception
+            WriteLog(pc.Name & " - kill process " & PID & " failed: " & ex.Message)
             Return False
         End Try
     End Function
@@ -510,6 +511,7 @@ Partial Public Class Form1
         ' This lists every service whose Win32_Service.ProcessID equals the selected process id.
         ' The menu item is visible only for svchost.exe.
         Dim objServicesCollection As ManagementObjectCollection = wmi.wmiQuery("SELECT Name FROM Win32_Service where ProcessID=" & pGrid_ID)
+        If objServicesCollection Is Nothing Then LostConnection() : Exit Sub
         For Each p In objServicesCollection
             sl = sl & CType(p("Name"), String) & vbNewLine
         Next
@@ -721,15 +723,15 @@ Partial Public Class Form1
         Dim hourOffset As Integer
 
         'parse input from scheduletime textbox
-        schedule_hour = ScheduleTime.Text.Substring(0, 2)
-        schedule_min = ScheduleTime.Text.Substring(3, 2)
+        schedule_hour = Split(ScheduleTime.Text, ":")(0)
+        schedule_min = Split(ScheduleTime.Text, ":")(1)
 
         'get offset from utc time
         hourOffset = TimeZone.CurrentTimeZone.GetUtcOffset(Date.Now).Hours
         ' ScheduleTime holds a local "HH:mm" time. The hour is shifted by the current UTC offset
         ' before it goes to ScheduleJob, so 14:30 at UTC+2 is sent as "12:30". Only the whole-hour
-        ' part of the offset is applied.
-        new_schedule_hour = schedule_hour - hourOffset      'hour minus offset
+        ' part of the offset is applied, and the hour wraps into 0-23.
+        new_schedule_hour = (schedule_hour - hourOffset + 24) Mod 24      'hour minus offset
 
         JobID = ScheduleJob(pc.Name, Trim(newprocess.Text), interactive.Checked, new_schedule_hour & ":" & schedule_min)
 
@@ -743,8 +745,7 @@ Partial Public Class Form1
     Private Sub ScheduleTime_TextChanged_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ScheduleTime.TextChanged
 
         ' The button is enabled only for exactly five characters split by ":" into hour 0–23 and
-        ' minute 0–59. ScheduleButton_Click depends on this when it reads fixed positions 0–1 and
-        ' 3–4.
+        ' minute 0–59. ScheduleButton_Click depends on this when it splits the text at ":".
         If ScheduleTime.Text.Length = 5 Then
 
             'Split the input

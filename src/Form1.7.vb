@@ -203,6 +203,7 @@ Partial Public Class Form1
         FillSwListView(ShowUpdates.Checked)
         sw_Wait_Panel.Visible = False
         Panel2.Text = "ready."
+        If e.Error IsNot Nothing Then MsgBox("An error occurred: " & e.Error.Message)
     End Sub
 
     Private Sub FillSwListView(ByVal IncludeUpdates As Boolean)
@@ -294,7 +295,7 @@ Partial Public Class Form1
         frmSW.swuninstsilent.Text = swGrid_UninstSilent
         ' An MSI uninstall string is rebuilt from the first "{" onward. "MsiExec.exe /I{GUID}"
         ' becomes "msiexec /x {GUID} /qn", a quiet removal instead of the stored /I command.
-        If swGrid_Uninst.ToLower.StartsWith("msiexec") Then
+        If swGrid_Uninst.ToLower.StartsWith("msiexec") AndAlso swGrid_Uninst.Contains("{") Then
             frmSW.swuninstsilent.Text = "msiexec /x " & swGrid_Uninst.Substring(swGrid_Uninst.IndexOf("{")) & " /qn"
         End If
         If String.IsNullOrEmpty(swGrid_URL) Then
@@ -303,7 +304,7 @@ Partial Public Class Form1
             frmSW.swURL.Text = swGrid_URL
         End If
         'disable button if no uninstall string
-        frmSW.btnUninstall.Enabled = Not String.IsNullOrEmpty(frmSW.swuninstsilent.Text)
+        frmSW.btnUninstall.Enabled = Not String.IsNullOrEmpty(frmSW.swuninstall.Text)
 
         frmSW.Show()
     End Sub
@@ -324,7 +325,7 @@ Partial Public Class Form1
         If Not String.IsNullOrEmpty(UninstallString) Then
             ' Same msiexec rewrite as in OpenSoftwarePropertiesDialog. Other strings go to
             ' RemoteExec unchanged.
-            If UninstallString.ToLower.StartsWith("msiexec") Then
+            If UninstallString.ToLower.StartsWith("msiexec") AndAlso UninstallString.Contains("{") Then
                 UninstallString = "msiexec /x " & UninstallString.Substring(UninstallString.IndexOf("{")) & " /qn"
             End If
         End If
@@ -366,7 +367,7 @@ Partial Public Class Form1
                 mnuSwName.Text = swGrid_Name
 
                 'disable uninstall menu if no uninstall string
-                If String.IsNullOrEmpty(swGrid_UninstSilent) Then
+                If String.IsNullOrEmpty(swGrid_Uninst) Then
                     mnuSwUninst.Enabled = False
                 Else
                     mnuSwUninst.Enabled = True
@@ -612,9 +613,9 @@ Partial Public Class Form1
 
     Private Sub AddPrinterForAllUsers()
         Try
-            ' /ga adds the connection for every user of the machine given by /c. Shell's timeout
-            ' is in milliseconds, so this waits at most 10 ms for rundll32.
-            Shell("rundll32 printui.dll,PrintUIEntry /ga /c\\" & PC.Name & " /n""" & addthisprinter.Text & """", vbHide, True, 10)
+            ' /ga adds the connection for every user of the machine given by /c. Shell waits until
+            ' rundll32 has finished.
+            Shell("rundll32 printui.dll,PrintUIEntry /ga /c\\" & PC.Name & " /n""" & addthisprinter.Text & """", vbHide, True)
             WriteLog(PC.Name & " - added network printer: " & addthisprinter.Text)
         Catch ex As Exception
             MsgBox("unable to add printer")
@@ -629,21 +630,27 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub AddPrinterForCurrent()
         Dim MyRegKey As RegistryKey
-        MyRegKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.Users, PC.Name)
-        Dim MySubKey As RegistryKey = MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers")
-        Dim strtemp As String
-        If MySubKey Is Nothing Then MyRegKey.OpenSubKey(PC.CurrentUserSID, True).CreateSubKey("Printers")
-        MySubKey = MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers\Connections")
-        If MySubKey Is Nothing Then MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers", True).CreateSubKey("Connections")
-        ' Only the first three backslashes become commas, which matches the key names
-        ' GetNetworkPrinters splits. "\\srv01\HP4" gives ",,srv01,HP4", and strTokens(2) = "srv01"
-        ' is written as Server.
-        strtemp = Replace(addthisprinter.Text, "\", ",", 1, 3)
-        Dim strTokens() As String = Split(strtemp, ",")
-        MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers\Connections", True).CreateSubKey(strtemp)
-        ' Provider and Server values accompany each connection key.
-        MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers\Connections\" & strtemp, True).SetValue("Provider", "win32spl.dll", RegistryValueKind.String)
-        MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers\Connections\" & strtemp, True).SetValue("Server", strTokens(2), RegistryValueKind.String)
+        Try
+            MyRegKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.Users, PC.Name)
+            Dim MySubKey As RegistryKey = MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers")
+            Dim strtemp As String
+            If MySubKey Is Nothing Then MyRegKey.OpenSubKey(PC.CurrentUserSID, True).CreateSubKey("Printers")
+            MySubKey = MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers\Connections")
+            If MySubKey Is Nothing Then MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers", True).CreateSubKey("Connections")
+            ' Only the first three backslashes become commas, which matches the key names
+            ' GetNetworkPrinters splits. "\\srv01\HP4" gives ",,srv01,HP4", and strTokens(2) = "srv01"
+            ' is written as Server.
+            strtemp = Replace(addthisprinter.Text, "\", ",", 1, 3)
+            Dim strTokens() As String = Split(strtemp, ",")
+            MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers\Connections", True).CreateSubKey(strtemp)
+            ' Provider and Server values accompany each connection key.
+            MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers\Connections\" & strtemp, True).SetValue("Provider", "win32spl.dll", RegistryValueKind.String)
+            MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers\Connections\" & strtemp, True).SetValue("Server", strTokens(2), RegistryValueKind.String)
+        Catch ex As Exception
+            ' A user hive that is not loaded (no SID key) or an unreachable registry ends here.
+            MsgBox("unable to add printer")
+            WriteLog(PC.Name & " - add printer for current user failed: " & ex.Message)
+        End Try
     End Sub
 
 #End Region

@@ -157,6 +157,8 @@ Private sDrivesInUse As String
     Private Sub ForThisUserToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ForThisUserToolStripMenuItem.Click
         Dim arrPrinters As Array
         arrPrinters = WMI.RegistryEnumKeys(PC.Name, RegistryHive.Users, PC.CurrentUserSID & "\Printers\Connections")
+        ' Nothing means the key has no subkeys, so there is nothing to delete.
+        If arrPrinters Is Nothing Then arrPrinters = New String() {}
         Dim subkey As String
         For Each subkey In arrPrinters
             ' Per-user connections are subkeys named after the UNC path with each backslash turned
@@ -178,9 +180,8 @@ Private sDrivesInUse As String
         ' disappears for every user of that computer.
         sCMD = "rundll32 printui.dll,PrintUIEntry /gd /c\\" & PC.Name & " /n""\\" & Replace(sServer, """", "") & "\" & Replace(sPrinter, """", "") & """"
         Try
-            ' Wait is True but Timeout is 10, in milliseconds, so this returns almost at once
-            ' instead of waiting for printui to finish.
-            Shell(sCMD, AppWinStyle.Hide, True, 10)
+            ' Wait is True with no timeout, so this returns once printui has finished.
+            Shell(sCMD, AppWinStyle.Hide, True)
             WriteLog(PC.Name & " - deleted network printer for all users: \\" & sServer & "\" & sPrinter)
         Catch ex As Exception
             MsgBox("unable to delete printer")
@@ -225,11 +226,10 @@ Private sDrivesInUse As String
         Else
             Try
                 For Each objpr In objskpr
-                    ' Every printer with this name, ignoring case, is deleted. True means no
-                    ' exception was raised, not that a match was found.
-                    If LCase(objpr("Name")) = LCase(PrinterName) Then objpr.Delete()
+                    ' Every printer with this name, ignoring case, is deleted. True means at least
+                    ' one was deleted without an exception.
+                    If LCase(objpr("Name")) = LCase(PrinterName) Then objpr.Delete() : blnResult = True
                 Next
-                blnResult = True
             Catch ex As Exception
                 blnResult = False
             End Try
@@ -256,8 +256,11 @@ Private sDrivesInUse As String
         If AltUserCheckBox.Checked = True Then
             Dim imp As New Impersonation
             If imp.impersonateValidUser(sAltDomainUser, sAltDomain, sAltPassword) = True Then
-                GetMappedDrives(PC.CurrentUserSID)
-                imp.undoImpersonation()
+                Try
+                    GetMappedDrives(PC.CurrentUserSID)
+                Finally
+                    imp.undoImpersonation()
+                End Try
             Else
                 MsgBox("user credentials not accepted")
             End If
@@ -377,8 +380,11 @@ Private sDrivesInUse As String
             Try
                 Dim imp As New Impersonation
                 If imp.impersonateValidUser(sAltDomainUser, sAltDomain, sAltPassword) = True Then
-                    Add_Mapped_Drive_API(letter, UNC_Path)
-                    imp.undoImpersonation()
+                    Try
+                        Add_Mapped_Drive_API(letter, UNC_Path)
+                    Finally
+                        imp.undoImpersonation()
+                    End Try
                 End If
             Catch ex As Exception
                 Add_Mapped_Drive_WMI(letter, UNC_Path)
@@ -472,7 +478,8 @@ Private sDrivesInUse As String
             Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(RegistryHive.Users, PC.Name).OpenSubKey(
                 regKey, True).SetValue("UserName", 0, RegistryValueKind.DWord)
         Catch ex As Exception
-            MsgBox("add mapped drive failed. " & vbNewLine & ex.Message)
+            ' The caller falls back to WMI.
+            Throw
         End Try
     End Sub
     Private Sub Add_Mapped_Drive_WMI(ByVal letter As String, ByVal UNC_Path As String)
@@ -532,8 +539,11 @@ Private sDrivesInUse As String
             If AltUserCheckBox.Checked = True Then
                 Dim imp As New Impersonation
                 If imp.impersonateValidUser(sAltDomainUser, sAltDomain, sAltPassword) = True Then
-                    Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(RegistryHive.Users, PC.Name).OpenSubKey(PC.CurrentUserSID & "\Network", True).DeleteSubKey(letter)
-                    imp.undoImpersonation()
+                    Try
+                        Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(RegistryHive.Users, PC.Name).OpenSubKey(PC.CurrentUserSID & "\Network", True).DeleteSubKey(letter)
+                    Finally
+                        imp.undoImpersonation()
+                    End Try
                 Else
                     ' If the alternate credentials are rejected, the key is deleted through WMI
                     ' under the tool's own account.
@@ -548,7 +558,7 @@ Private sDrivesInUse As String
             sDrivesInUse = sDrivesInUse.Replace(letter & ":", "")
             GetMappedDrives(PC.CurrentUserSID)
         Catch ex As Exception
-
+            MsgBox("delete mapped drive failed. " & vbNewLine & ex.Message)
         End Try
     End Sub
 

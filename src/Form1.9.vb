@@ -102,8 +102,8 @@ Partial Public Class Form1
         Dim psFILE As String = My.Application.Info.DirectoryPath & "\files\psexec.exe"
         Try
             ' Empty user and password, progress UI shown, 100 ms connection timeout, and an
-            ' existing file is not overwritten.
-            My.Computer.Network.DownloadFile(psURL, psFILE, "", "", True, 100, False)
+            ' existing file is overwritten.
+            My.Computer.Network.DownloadFile(psURL, psFILE, "", "", True, 100, True)
         Catch ex As System.Net.WebException
             ' If the download fails on a web error, the URL opens in the default browser for a
             ' manual download.
@@ -387,6 +387,8 @@ Partial Public Class Form1
     Private Sub SaveToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles SaveToolStripMenuItem.Click
         Me.Refresh()
         SaveFileDialog1.FileName = pc.Name.ToString()
+        ' Append turns the overwrite warning off on this shared dialog; Save needs it back.
+        SaveFileDialog1.OverwritePrompt = True
         If SaveFileDialog1.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
         If (SaveFileDialog1.FileName.ToString() = "") Then Exit Sub
         Dim SelectedFile As String = SaveFileDialog1.FileName.ToString()
@@ -500,6 +502,8 @@ Partial Public Class Form1
     Private Sub ToolbarEnabled_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ToolbarEnabled.Click
         If ToolbarEnabled.Checked = True Then
             ToolStrip1.Enabled = True
+        Else
+            ToolStrip1.Enabled = False
         End If
 
     End Sub

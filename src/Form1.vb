@@ -345,14 +345,17 @@ Partial Public Class Form1
                 If AltUserCheckBox.Checked = True Then
                     Dim objUser As New Impersonation
                     If objUser.impersonateValidUser(sAltDomainUser, sAltDomain, sAltPassword) Then
-                        Call SetProxy(ie.Text)
-                        objUser.undoImpersonation()
+                        Try
+                            Call SetProxy(ie.Text)
+                        Finally
+                            objUser.undoImpersonation()
+                        End Try
                     End If
                 Else
                     Call SetProxy(ie.Text)
                 End If
             Catch ex As Exception
-
+                MsgBox("unable to set proxy" & vbNewLine & ex.Message)
             End Try
         End If
     End Sub

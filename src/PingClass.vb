@@ -27,9 +27,9 @@ Public Class PingClass
             If rstatus = "Success" Then
                 Dim Temp_IP As String = reply.Address.ToString
                 ' A colon marks an IPv6 reply; the label should show IPv4, so GetIP4Address
-                ' supplies one instead.
+                ' looks up the computer's IPv4 address instead.
                 If Temp_IP.Contains(":") = True Then
-                    Form1.Label_IP.Text = GetIP4Address(Temp_IP)
+                    Form1.Label_IP.Text = GetIP4Address(strComputer)
                 Else
                     Form1.Label_IP.Text = Temp_IP
                 End If
@@ -42,6 +42,8 @@ Public Class PingClass
         Catch ex As PingException
             ' Only PingException is caught here; other exceptions reach the caller.
             Return False
+        Finally
+            pingSender.Dispose()
         End Try
 
         If rstatus = "Success" Then
@@ -56,22 +58,23 @@ Public Class PingClass
 
 
         If String.IsNullOrEmpty(strComputer) Then
-            Return False
+            Return ""
         End If
 
         Dim IP As String = ""
 
         Try
 
-            Dim pingSender As New Ping
+            Using pingSender As New Ping
 
-            Dim reply = pingSender.Send(strComputer)
-            Dim rstatus = reply.Status.ToString
+                Dim reply = pingSender.Send(strComputer)
+                Dim rstatus = reply.Status.ToString
 
-            ' A non-success reply or any exception leaves IP empty.
-            If rstatus = "Success" Then
-                IP = reply.Address.ToString
-            End If
+                ' A non-success reply or any exception leaves IP empty.
+                If rstatus = "Success" Then
+                    IP = reply.Address.ToString
+                End If
+            End Using
 
         Catch ex As System.Exception
             'do nothing with it

@@ -264,13 +264,19 @@ Namespace System.Management
         End Function
 
         ' Runs the static-address part of a VBScript file, as the program's static-address script
-        ' uses it: name = Array("...", ...) lines, then .EnableStatic(ips, masks) and
-        ' .SetGateways(gateways, metrics) calls applied to every IP-enabled
-        ' Win32_NetworkAdapterConfiguration, and .DeleteFile("C:\...") on this computer. Nothing
-        ' else in the script is interpreted.
+        ' uses it: an .ExecQuery("...") of Win32_NetworkAdapterConfiguration, name = Array("...", ...)
+        ' lines, then .EnableStatic(ips, masks) and .SetGateways(gateways, metrics) calls applied to
+        ' the adapters the query found, and .DeleteFile("C:\...") on this computer. Nothing else in
+        ' the script is interpreted.
         Private Sub RunScript(file As String)
             Dim vars As New Dictionary(Of String, String())(StringComparer.OrdinalIgnoreCase)
+            Dim nics As New List(Of Inst)
             For Each l In IO.File.ReadAllLines(file)
+                Dim q = Regex.Match(l, "\.ExecQuery\(\s*""([^""]*)""", RegexOptions.IgnoreCase)
+                If q.Success Then
+                    nics = Query(q.Groups(1).Value, Nothing).Select(Function(o) o.Target).ToList()
+                    Continue For
+                End If
                 Dim m = Regex.Match(l, "^\s*(\w+)\s*=\s*Array\((.*)\)\s*$", RegexOptions.IgnoreCase)
                 If m.Success Then
                     vars(m.Groups(1).Value) = Regex.Matches(m.Groups(2).Value, """((?:[^""]|"""")*)""|([^,\s]+)").Cast(Of Match)().
@@ -282,7 +288,7 @@ Namespace System.Management
                     Dim x As String() = Nothing, y As String() = Nothing
                     vars.TryGetValue(m.Groups(2).Value, x)
                     vars.TryGetValue(m.Groups(3).Value, y)
-                    For Each n In OfClass("Win32_NetworkAdapterConfiguration").FindAll(Function(i) True.Equals(i.G("IPEnabled")))
+                    For Each n In nics
                         Nic(m.Groups(1).Value.ToLowerInvariant(), n, x, y)
                     Next
                     Continue For

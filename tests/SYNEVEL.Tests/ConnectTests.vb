@@ -85,6 +85,7 @@ Public Class ConnectTests
                Main.Ping.PerformClick()
            End Sub)
         Assert.Equal({"", "no reply from nosuchpc.invalid"}, {Text(Main.Label_IP), Ui(Function() Main.Panel2.Text)})
+        Assert.Equal("", PingClass.GetIPfromName(""))
     End Sub
 
     <Fact>
@@ -174,9 +175,10 @@ Public Class ConnectTests
                    Main.proxyset.PerformClick()
                End Sub)
         Next
-        ' The write itself needs the remote registry (follow-through): no error is shown.
-        Assert.Equal(1, Messages.Count)
+        ' The write itself needs the remote registry (follow-through): its error is shown.
+        Assert.Equal(3, Messages.Count)
         Assert.EndsWith("proxy server should be in the form:" & vbCrLf & "<server>:<port>", Messages(0))
+        Assert.Contains("unable to set proxy", Messages(2))
         Raise(Main.ielabel, "OnClick")  ' back to "ie version": clearing the form keeps the label's mode
     End Sub
 

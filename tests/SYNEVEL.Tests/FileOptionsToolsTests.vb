@@ -307,6 +307,18 @@ Public Class FileOptionsToolsTests
     End Sub
 
     <Fact>
+    Public Sub J41_CommandWindowGoesOnPastALargeErrorOutput()
+        Ui(Sub() Main.cmdtorun.Text = "yes e | head -c 200000 >&2; echo done")
+        Main.BeginInvoke(Sub() Press("test", "Button4"))
+        Dim until As Date = Now.AddSeconds(30)
+        Do Until Calls().Contains("cmd.exe stdin: exit") OrElse Now > until
+            Threading.Thread.Sleep(200)
+        Loop
+        Assert.Contains("cmd.exe stdin: exit", Calls())
+        WaitUntil(Function() Main.testbox.Text.Contains("done"))
+    End Sub
+
+    <Fact>
     Public Sub J41_ScreenshotIsTakenWithTheCaptureTool()
         Connect()
         Dim image As String = Path.Combine(here, "localhost.jpg")

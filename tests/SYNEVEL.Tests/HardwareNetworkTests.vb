@@ -73,6 +73,14 @@ Public Class HardwareNetworkTests
     End Sub
 
     <Fact>
+    Public Sub J11_NoFixedDiskStillEndsReady()
+        Edit(Function(t) t.Replace("DriveType:uint32=3", "DriveType:uint32=2"))
+        Connect()
+        Hardware()
+        Assert.Equal({"0", "ready"}, Ui(Function() {CStr(Main.hdCombo.Items.Count), Main.Panel2.Text}))
+    End Sub
+
+    <Fact>
     Public Sub J11_BaseboardSerialOtherMakeLastChassisCodeAndDriveUsageBar()
         Edit(Function(t) t.Replace("Manufacturer=Dell Inc." & vbLf & "Model=OptiPlex 790", "Manufacturer=Hewlett-Packard" & vbLf & "Model=HP Compaq 8200").
                  Replace("Version=A00" & vbLf & "SerialNumber=", "Version=A00" & vbLf & "SerialNumber=CZC1234") &
@@ -98,7 +106,8 @@ Public Class HardwareNetworkTests
     <Fact>
     Public Sub J12_DetailWindowsShowProcessorMemoryVideoAndSound()
         File.AppendAllText(Data, "[Win32_PhysicalMemory]" & vbLf & "Name=Physical Memory" & vbLf & "DeviceLocator=DIMM4" & vbLf & "Capacity:uint64=1073741824" & vbLf &
-                           "FormFactor:uint16=12" & vbLf & "MemoryType:uint16=21" & vbLf & "TypeDetail:uint16=132" & vbLf & "Status=OK" & vbLf)
+                           "FormFactor:uint16=12" & vbLf & "MemoryType:uint16=21" & vbLf & "TypeDetail:uint16=132" & vbLf & "Status=OK" & vbLf &
+                           "[Win32_VideoController]" & vbLf & "Name=Idle Adapter" & vbLf)
         Connect()
         Hardware()
         Dim cpu As Fm_HWInfo_Display = Detail(Main.cpu_info_lbl)
@@ -117,6 +126,7 @@ Public Class HardwareNetworkTests
         Dim video As Fm_HWInfo_Display = Detail(Main.video_label)
         Assert.Equal("LOCALHOST - Video Controller Information", video.Text)
         Assert.Contains("H Res: 1920" & vbNewLine & "V Res: 1080", video.Info_TextBox.Text)
+        Assert.Contains("Idle Adapter" & vbNewLine & "Driver: ", video.Info_TextBox.Text)
         Dim sound As Fm_HWInfo_Display = Detail(Main.audio_label)
         Assert.Equal("LOCALHOST - Sound Device", sound.Text)
         Assert.Contains("Name: Realtek High Definition Audio", sound.Info_TextBox.Text)
@@ -170,6 +180,15 @@ Public Class HardwareNetworkTests
     End Sub
 
     <Fact>
+    Public Sub J13_NoAdapterWithTheAddressLeavesNoEarlierValues()
+        Connect()
+        Network()
+        Ui(Sub() Main.wmi.wmiQuery("SELECT * FROM Win32_NetworkAdapterConfiguration WHERE Index = 7").Cast(Of Management.ManagementObject).First().InvokeMethod("EnableStatic", New Object() {New String() {"10.1.1.1"}, New String() {"255.0.0.0"}}))
+        Network()
+        Assert.Equal({"", "", "", ""}, Ui(Function() {Main.macaddress.Text, Main.subnet.Text, Main.gateway.Text, Main.dnsservers.Text}))
+    End Sub
+
+    <Fact>
     Public Sub J14_SetDnsServersAndBlankClears()
         Edit(Function(t) t.Replace("NameServer=" & vbLf, "NameServer=10.20.0.10" & vbLf))
         Connect()
@@ -200,6 +219,7 @@ Public Class HardwareNetworkTests
 
     <Fact>
     Public Sub J15_StaticThroughTheScriptThenBackToDhcp()
+        File.AppendAllText(Data, "[Win32_NetworkAdapterConfiguration]" & vbLf & "Index:uint32=12" & vbLf & "IPEnabled:boolean=True" & vbLf & "IPAddress:string[]=10.9.9.9" & vbLf & "IPSubnet:string[]=255.255.255.0" & vbLf)
         Connect()
         Network()
         Ui(Sub()
@@ -212,6 +232,8 @@ Public Class HardwareNetworkTests
         Assert.Equal("127.0.0.9", Ui(Function() Main.gateway.Text))
         Assert.True(Ui(Function() Main.dhcpbutton.Visible And Not Main.staticbutton.Visible))
         Assert.False(File.Exists("/localhost/c$/static.vbs"))
+        ' Only the connected adapter is changed.
+        Assert.Equal("255.255.255.0", Ui(Function() String.Join(",", CType(Main.wmi.wmiQuery("SELECT IPSubnet FROM Win32_NetworkAdapterConfiguration WHERE Index = 12").Cast(Of Management.ManagementObject).First()("IPSubnet"), String()))))
         Ui(Sub() Main.dhcpbutton.PerformClick())
         WaitUntil(Function() Main.networkupdate.Enabled AndAlso Main.lblDhcp.Text = "DHCP Server : 10.20.0.5")
         Assert.True(Ui(Function() Main.staticbutton.Visible And Main.ConnectionExists))

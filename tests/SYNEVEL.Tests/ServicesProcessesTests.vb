@@ -175,6 +175,20 @@ Public Class ServicesProcessesTests
         Assert.Null(Row(Svc, 3, "Spooler"))
         Assert.Equal(13, Ui(Function() Svc.Items.Count))
         Assert.All(Messages, Sub(m) Assert.StartsWith("DELETE  SPOOLER ?: Are you sure", m))
+        ' Deleting a service that is not there gives the not-found code.
+        Assert.Equal(-1, Form1.UninstallService("NoSuchService"))
+    End Sub
+
+    <Fact>
+    Public Sub J19_J26_LostConnectionIsAFailedStopAndEndsTheSvchostListing()
+        Load(Procs)
+        Pick(Procs, 1, "988")
+        Load(Svc)
+        Pick(Svc, 3, "Spooler")
+        Ui(Sub() Main.wmi.wmiQuery("SELECT * FROM Win32_OperatingSystem").Cast(Of Management.ManagementObject).First().InvokeMethod("Win32Shutdown", New Object() {1, 0}))
+        Ui(Sub() Main.svcstop.PerformClick())
+        Ui(Sub() Main.svchostMenuItem.PerformClick())
+        Assert.Equal("Error: Unknown return code [-1]", Messages.Last())
     End Sub
 
     <Fact>

@@ -138,6 +138,7 @@ Public Class SoftwarePrintersTests
 
     <Fact>
     Public Sub J30_OnlyMsiUninstallStringsAreRewrittenAndNoStringMeansNoUninstall()
+        AddData(Uninst & "N1]" & vbLf & "DisplayName=No Brace" & vbLf & "UninstallString=MsiExec.exe /X NoBrace" & vbLf & Uninst & "N2]" & vbLf & "DisplayName=No String")
         LoadSoftware()
         SelectSoftware("Example Packer 9.20 (x64 edition)")
         Assert.True(Ui(Function() Main.mnuSwUninst.Enabled))
@@ -146,8 +147,13 @@ Public Class SoftwarePrintersTests
         SelectSoftware("Example Document Viewer 10.1.4")
         Ui(Sub() Main.mnuSwProps.PerformClick())
         Assert.Equal("msiexec /x {9D3E61B2-0C4F-4A87-B5E2-61F0A7C48D05} /qn", Ui(Function() OpenSwInfo().swuninstsilent.Text))
-        Ui(Sub() Main.ShowUpdates.Checked = True)
-        SelectSoftware("Security Update for Windows 7 (KB2532531)")
+        ' An msiexec string with no product code in braces is kept as it is.
+        SelectSoftware("No Brace")
+        Ui(Sub() Main.mnuSwProps.PerformClick())
+        Assert.True(Ui(Function() OpenSwInfo().btnUninstall.Enabled And Main.mnuSwUninst.Enabled))
+        Ui(Sub() Main.mnuSwUninst.PerformClick())
+        Assert.Equal(1, Processes("MsiExec.exe /X NoBrace"))
+        SelectSoftware("No String")
         Assert.False(Ui(Function() Main.mnuSwUninst.Enabled))
         Ui(Sub() Main.mnuSwProps.PerformClick())
         Assert.False(Ui(Function() OpenSwInfo().btnUninstall.Enabled))
@@ -209,6 +215,8 @@ Public Class SoftwarePrintersTests
         Ui(Sub() Main.ptrproperties.PerformClick())
         Ui(Sub() Main.ForThisUserToolStripMenuItem.PerformClick())
         Assert.Null(Ui(Function() Main.wmi.RegistryEnumKeys("localhost", Microsoft.Win32.RegistryHive.Users, "S-1-5-21-1715567821-926492609-3039255073-1108\Printers\Connections")))
+        ' No connections left: nothing to delete.
+        Ui(Sub() Main.ForThisUserToolStripMenuItem.PerformClick())
         Ui(Sub() Main.printerGrid.Rows.Add("HP4", "printsrv01"))
         RightClick(3)
         Ui(Sub() Main.ForAllUsersToolStripMenuItem.PerformClick())
@@ -232,7 +240,10 @@ Public Class SoftwarePrintersTests
         Assert.False(Ui(Function() Main.AddPrinterButton.Enabled))
         Ui(Sub() Main.addnwkptrMenuItem.PerformClick())
         Ui(Sub() Main.addptr4all.Checked = False)
-        StopsAtRemoteRegistry(Sub() Main.AddPrinterButton.PerformClick())
+        ' The remote-registry client is missing here: the failure is shown and the cursor restored.
+        Ui(Sub() Main.AddPrinterButton.PerformClick())
+        Assert.EndsWith("unable to add printer", Messages.Last())
+        Assert.Equal(Cursors.Default, Ui(Function() Main.Cursor))
     End Sub
 
     <Fact>
@@ -268,8 +279,9 @@ Public Class SoftwarePrintersTests
         Next
         Assert.Equal("Q", Ui(Function() Main.addmappeddrive_letter.Text))
         Ui(Sub() Main.addmappeddrive_path.Text = "\\filesrv01\docs")
+        ' The remote-registry write fails here, so the drive is added through WMI.
         StopsAtRemoteRegistry(Sub() Main.addmappeddrive_button.PerformClick())
-        Assert.Contains("add mapped drive failed.", Messages.Last())
+        Assert.Equal("\\filesrv01\docs", Ui(Function() Main.wmi.RegistryGetStringValue("localhost", Microsoft.Win32.RegistryHive.Users, "S-1-5-21-1715567821-926492609-3039255073-1108\Network\Q", "RemotePath")))
     End Sub
 
     <Fact>
