@@ -594,7 +594,7 @@ Partial Public Class Form1
         Dim output As IO.StreamReader = pProcess.StandardOutput
         Dim errors As IO.StreamReader = pProcess.StandardError
         ' The error output is read alongside, so a full error pipe cannot stop cmd.
-        Dim errorText As Threading.Tasks.Task(Of String) = errors.ReadToEndAsync()
+        errors.ReadToEndAsync()
         ' "exit" follows the command so cmd ends and EndOfStream can become true.
         writer.Write(Command_txt & Environment.NewLine)
         writer.Write("exit" & Environment.NewLine)
@@ -647,7 +647,7 @@ Partial Public Class Form1
         Dim Sou As System.IO.StreamReader = Pro.StandardOutput
         Dim Ser As System.IO.StreamReader = Pro.StandardError
         ' The error output is read alongside, so a full error pipe cannot stop cmd.
-        Dim errorText As Threading.Tasks.Task(Of String) = Ser.ReadToEndAsync()
+        Ser.ReadToEndAsync()
         'Enables Auto Flush so That Input Written To Stream Should Be Automatically Pased To Cmd.exe 
         Sin.AutoFlush = True
 
