@@ -461,18 +461,18 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub UpdateServiceDetail(ByVal ServiceName As String, ByVal Column As ServiceColumn, ByVal NewValue As String)
         For Each svcrow As DataRow In SvcDataTable.Rows
-            If svcrow(3).ToString.ToLower = ServiceName.ToLower Then
+            If svcrow(ServiceColumn.Name).ToString.ToLower = ServiceName.ToLower Then
                 svcrow(Column) = NewValue
                 Exit For
             End If
         Next
         For Each itm As ListViewItem In ListView_Services.Items
-            If itm.SubItems(3).Text.ToLower = ServiceName.ToLower Then
+            If itm.SubItems(ServiceColumn.Name).Text.ToLower = ServiceName.ToLower Then
                 itm.SubItems(Column).Text = NewValue
                 If Column = ServiceColumn.State Then
                     Dim sc As Color = Color.DarkGreen
                     Dim sci As Integer = 0
-                    If itm.SubItems(1).Text.ToLower = "stopped" Then
+                    If itm.SubItems(ServiceColumn.State).Text.ToLower = "stopped" Then
                         sci = 1
                         sc = System.Drawing.Color.DarkRed
                     End If

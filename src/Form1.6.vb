@@ -642,7 +642,7 @@ Partial Public Class Form1
         If interactive.Checked Then
             'launch process using PSEXEC for interactive [-i]
             If psexecpath.Text <> "" Then
-                synevelPSEXEC("-d -i " & newprocess.Text, 0, True, "C")
+                synevelPSEXEC("-d -i " & newprocess.Text, AppWinStyle.Hide, True, "C")
                 WriteLog(pc.Name & " - psexec started remote process: " & newprocess.Text)
                 ' The short wait gives the new process time to appear before the list is reloaded.
                 Thread.Sleep(800)                           'wait a few miliseconds

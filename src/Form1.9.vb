@@ -210,7 +210,7 @@ Partial Public Class Form1
         ' With a psexec path set, a remote cmd opens through psexec. Otherwise it falls back to
         ' telnet.
         If Not psexecfile = "" Then
-            synevelPSEXEC("cmd", 1, False, "C")
+            synevelPSEXEC("cmd", AppWinStyle.NormalFocus, False, "C")
             Exit Sub
         End If
         Telnet()
