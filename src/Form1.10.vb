@@ -444,7 +444,6 @@ Partial Public Class Form1
     End Function
     Private Function ProcessOwner(ByVal ProcessName As String) As String
         On Error Resume Next
-        Dim sTemp As String = ""
         Dim WMIprocess As ManagementObject
         Dim WMIprocessCollection As ManagementObjectCollection
         Dim WMIprocessesEnum As ManagementObjectCollection.ManagementObjectEnumerator

@@ -280,15 +280,10 @@ Partial Public Class Form1
 
     Public Function RegistryGetBinaryValue(ByVal machineName As String, ByVal registryHive As Microsoft.Win32.RegistryHive, ByVal subKeyName As String, ByVal valueName As String) As String
 
-        ' Get the local machine registry base key
-        Dim localMachineRegKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine
-
-        ' Define temporary variables
-        Dim temp0 As Object = RegistryKey.OpenRemoteBaseKey(registryHive, machineName).OpenSubKey(subKeyName).GetValue(valueName)
         ' A value that is not binary makes this cast fail; a missing value stays Nothing.
-        Dim deref As Byte() = CType(temp0, Byte())
+        Dim valueBytes As Byte() = CType(RegistryKey.OpenRemoteBaseKey(registryHive, machineName).OpenSubKey(subKeyName).GetValue(valueName), Byte())
 
-        Return BinToHex(deref)
+        Return BinToHex(valueBytes)
     End Function
 
     Private Function BinToHex(ByVal data As Byte()) As String

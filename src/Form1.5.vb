@@ -113,9 +113,8 @@ Partial Public Class Form1
         ' Invoke the Delete() method for a service 
         Dim result As Integer
         Try
-            Dim inparams As ManagementBaseObject = Nothing
             ' Delete takes no input parameters, so Nothing is passed.
-            Dim outparams As ManagementBaseObject = o.InvokeMethod("delete", inparams, Nothing)
+            Dim outparams As ManagementBaseObject = o.InvokeMethod("delete", Nothing, Nothing)
             result = CInt(outparams("ReturnValue").Value)
         Catch ex As Exception
             If ex.Message.ToLower.Trim = "not found" OrElse ex.GetHashCode = 41149443 Then

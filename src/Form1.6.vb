@@ -286,8 +286,6 @@ Partial Public Class Form1
             Exit Sub
         End If
 
-        Dim WorkingSize As Long
-
         'Process WMI objects and write data to processes datagrid
         For Each P In objProcectCollection
             rowProc = ProcDataTable.NewRow
@@ -297,7 +295,6 @@ Partial Public Class Form1
                 ' WorkingSetSize arrives in bytes and is shown in KB, so 4,194,304 becomes 4096. The
                 ' byte count is read as a Long, so a working set above 2 GB still converts.
                 Try
-                    WorkingSize = CType(P("WorkingSetSize"), Long)
                     .Item("WorkingSetSize") = CType(P("WorkingSetSize"), Long) / 1024
                 Catch ex As Exception
                     .Item("WorkingSetSize") = 0
@@ -407,7 +404,7 @@ Partial Public Class Form1
             strReturn = New String(1) {}                                          'return value array
             ' GetOwner writes its out parameters into this two-slot array: slot 0 gets the user
             ' name and slot 1 the domain.
-            objProcess.InvokeMethod("GetOwner", CType(strReturn, Object()))       'invoke getowner method of object
+            objProcess.InvokeMethod("GetOwner", strReturn)                        'invoke getowner method of object
             strUser = strReturn(0)                                                'get username from return value array
             strDomain = strReturn(1)                                              'get domain from return value array
         Next
@@ -647,8 +644,6 @@ Partial Public Class Form1
                 ' The short wait gives the new process time to appear before the list is reloaded.
                 Thread.Sleep(800)                           'wait a few miliseconds
                 ListView_Processes.Items.Clear()            'clear the current processes listview
-
-                Dim worker As New System.ComponentModel.BackgroundWorker 'Create a new BackgroundWorker
 
                 RefreshProcesses()                          'refresh processes listview
             Else

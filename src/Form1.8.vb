@@ -217,9 +217,8 @@ Private sDrivesInUse As String
     Private Function DeleteLocalPrinter_WMI(ByVal PrinterName As String) As Boolean
         Dim objpr As ManagementObject
         Dim objskpr As ManagementObjectCollection
-        Dim oqpr As String = "Select * from Win32_Printer"
         Dim blnResult As Boolean
-        objskpr = wmi.wmiQuery(oqpr)
+        objskpr = wmi.wmiQuery("Select * from Win32_Printer")
         ' A Nothing result means WMI is unreachable. blnResult stays False.
         If objskpr Is Nothing Then
             LostConnection()

@@ -390,9 +390,8 @@ Partial Public Class Form1
         ' Append turns the overwrite warning off on this shared dialog; Save needs it back.
         SaveFileDialog1.OverwritePrompt = True
         If SaveFileDialog1.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
-        If (SaveFileDialog1.FileName.ToString() = "") Then Exit Sub
-        Dim SelectedFile As String = SaveFileDialog1.FileName.ToString()
-        OutputToFile(SelectedFile, False)
+        If (SaveFileDialog1.FileName = "") Then Exit Sub
+        OutputToFile(SaveFileDialog1.FileName, False)
         Me.Refresh()
     End Sub
     Private Sub AppendToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles AppendToolStripMenuItem.Click
@@ -400,9 +399,8 @@ Partial Public Class Form1
         ' Append picks an existing file, so the overwrite warning is turned off.
         SaveFileDialog1.OverwritePrompt = False
         If SaveFileDialog1.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
-        If SaveFileDialog1.FileName.ToString() = "" Then Exit Sub
-        Dim SelectedFile As String = SaveFileDialog1.FileName.ToString()
-        OutputToFile(SelectedFile, True)
+        If SaveFileDialog1.FileName = "" Then Exit Sub
+        OutputToFile(SaveFileDialog1.FileName, True)
         Me.Refresh()
     End Sub
     Private Sub OutputToFile(ByVal filename As String, ByVal bAppend As Boolean)

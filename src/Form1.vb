@@ -300,7 +300,7 @@ Partial Public Class Form1
         Try
             ' ProxyServer is only read when ProxyEnable is 1. A missing key or value leaves the
             ' proxy blank.
-            If Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(RegistryHive.Users, PC.Name).OpenSubKey(regloc).GetValue("ProxyEnable") = CInt(1) Then
+            If Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(RegistryHive.Users, PC.Name).OpenSubKey(regloc).GetValue("ProxyEnable") = 1 Then
                 PC.IEProxy = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(RegistryHive.Users, PC.Name).OpenSubKey(regloc).GetValue("ProxyServer")
             Else
                 PC.IEProxy = ""
