@@ -459,19 +459,19 @@ Partial Public Class Form1
         WMIprocessesEnum = WMIprocessCollection.GetEnumerator
         While WMIprocessesEnum.MoveNext
             WMIprocess = DirectCast(WMIprocessesEnum.Current, ManagementObject)
-            ' GetOwner fills its output parameters in order, user then domain, so G(0) is the user
-            ' and G(1) is the domain.
-            Dim G(1) As String
-            WMIprocess.InvokeMethod("GetOwner", G)
-            PC.CurrentUser = G(0)
-            PC.CurrentUserDomain = G(1)
-            Dim sTemp1 As String = G(1).ToUpper & "\" & G(0)
-            If users.Contains(sTemp1) = False Then
-                users.Add(sTemp1)
+            ' GetOwner fills its output parameters in order, user then domain, so ownerArgs(0) is the
+            ' user and ownerArgs(1) is the domain.
+            Dim ownerArgs(1) As String
+            WMIprocess.InvokeMethod("GetOwner", ownerArgs)
+            PC.CurrentUser = ownerArgs(0)
+            PC.CurrentUserDomain = ownerArgs(1)
+            Dim domainUser As String = ownerArgs(1).ToUpper & "\" & ownerArgs(0)
+            If users.Contains(domainUser) = False Then
+                users.Add(domainUser)
             End If
-            Dim H(0) As String
-            WMIprocess.InvokeMethod("GetOwnerSID", H)
-            PC.CurrentUserSID = H(0)
+            Dim sidArgs(0) As String
+            WMIprocess.InvokeMethod("GetOwnerSID", sidArgs)
+            PC.CurrentUserSID = sidArgs(0)
         End While
         WMIprocessesEnum.Dispose()
         PC.CurrentUsers = users
@@ -486,12 +486,12 @@ Partial Public Class Form1
         Dim loggedonsid As Array
         Dim sAns As String = ""
         Dim sidstring As String
-        Dim secret As Object
-        Dim objGroup As Object
-        Dim secu As Object
+        Dim localWmi As Object
+        Dim sidAccount As Object
+        Dim remoteWmi As Object
         Try
-            secret = GetObject("winmgmts:")
-            secu = GetObject("winmgmts:{impersonationLevel=impersonate}!\\" & PC.Name & "\root\cimv2")
+            localWmi = GetObject("winmgmts:")
+            remoteWmi = GetObject("winmgmts:{impersonationLevel=impersonate}!\\" & PC.Name & "\root\cimv2")
         Catch ex As Exception
             Return "error"
         End Try
@@ -516,8 +516,8 @@ Partial Public Class Form1
                 ' do nothing to speed up process
             Else
                 Try
-                    objGroup = secu.Get("Win32_SID.SID='" & sidstring & "'")
-                    If UCase(objGroup.accountname) = UCase(Username) Then
+                    sidAccount = remoteWmi.Get("Win32_SID.SID='" & sidstring & "'")
+                    If UCase(sidAccount.accountname) = UCase(Username) Then
                         sAns = sidstring
                         Return sAns
                     End If

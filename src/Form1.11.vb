@@ -527,7 +527,7 @@ Partial Public Class Form1
         computername.AutoCompleteCustomSource.Add(LCase(strComputer))
         computername.AutoCompleteSource = AutoCompleteSource.CustomSource
     End Sub
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles exec.Click
+    Private Sub exec_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles exec.Click
         ' The file is first copied into the remote system directory so the command can be found
         ' there.
         If copy.Checked = True Then
@@ -675,7 +675,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub Button2_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
 
         ListEventLog("Print", "EXAMPLEDOM\sample_user")
     End Sub

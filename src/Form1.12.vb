@@ -122,7 +122,7 @@ Partial Public Class Form1
 
     End Function
 
-    Private Sub btn_AddDomAdmins_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_AddGroup.Click
+    Private Sub btn_AddGroup_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_AddGroup.Click
         AddtoLocalGroup("Administrators", groupToAdd.Text)
     End Sub
 
@@ -230,11 +230,11 @@ Partial Public Class Form1
             ' case.
             For Each verkey In key.GetSubKeyNames
                 For Each subkey In key.OpenSubKey(verkey).GetSubKeyNames
-                    For Each subsubkey In key.OpenSubKey(verkey & "\" & subkey).GetValueNames
-                        If subsubkey = "HardwareID" Then
+                    For Each valueName In key.OpenSubKey(verkey & "\" & subkey).GetValueNames
+                        If valueName = "HardwareID" Then
                             Dim hasControl As Boolean = False
-                            For Each value In key.OpenSubKey(verkey & "\" & subkey).GetSubKeyNames
-                                If value = "Control" Then
+                            For Each childKeyName In key.OpenSubKey(verkey & "\" & subkey).GetSubKeyNames
+                                If childKeyName = "Control" Then
                                     hasControl = True
                                 End If
                             Next

@@ -270,14 +270,14 @@ Partial Public Class Form1
     End Sub
 
     Private Sub UpdateDiskGraph(ByVal FillPercent As Integer)
-        Dim lvBackColor As Color = Color.Khaki
+        Dim barStartColor As Color = Color.Khaki
         Dim background As New Bitmap(PicBox.Width, PicBox.Height)
         Dim gfxA As Graphics
         gfxA = Graphics.FromImage(background)
         Dim gPath As New System.Drawing.Drawing2D.GraphicsPath
         ' The gradient runs from khaki to a colour whose red rises and green falls with usage. At
         ' 75%, that colour is R 191, G 64.
-        Dim grad As New System.Drawing.Drawing2D.LinearGradientBrush(New PointF(0, 0), New PointF(PicBox.Width, 0), lvBackColor, Color.FromArgb(255 / 100 * FillPercent, 255 / 100 * (100 - FillPercent), 0))
+        Dim grad As New System.Drawing.Drawing2D.LinearGradientBrush(New PointF(0, 0), New PointF(PicBox.Width, 0), barStartColor, Color.FromArgb(255 / 100 * FillPercent, 255 / 100 * (100 - FillPercent), 0))
         ' Only the used share of the width is filled: 75% of a 200 px box gives 150 px. Because
         ' the gradient spans the full width, a fuller bar shows more of the end colour.
         gPath.AddRectangle(New Rectangle(0, 0, PicBox.Width / 100 * FillPercent, PicBox.Height))

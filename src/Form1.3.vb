@@ -541,16 +541,16 @@ Partial Public Class Form1
             PC.DNSServers = dnslist
 
             'retreive dns suffix
-            Dim sfxlist As New ArrayList
+            Dim suffixList As New ArrayList
             ' Only a NullReferenceException is caught here. Any other exception ends DoWork and is
             ' reported through the completed event's Error.
             Try
                 For Each suffix As String In objItem("DNSDomainSuffixSearchOrder")
-                    sfxlist.Add(suffix)
+                    suffixList.Add(suffix)
                 Next
             Catch ex As NullReferenceException
             End Try
-            PC.DNSDomainSuffixSearchOrder = sfxlist
+            PC.DNSDomainSuffixSearchOrder = suffixList
 
             ' Read from the registry rather than WMI. It is re-read for each matching adapter, and
             ' the last read is kept.
@@ -624,7 +624,7 @@ Partial Public Class Form1
             Dim key As String
             Dim arr_srch_addr As Array
             Dim counter As Integer
-            Dim v_ipaddress As String
+            Dim dnsServerList As String
 
             ' Blank or whitespace-only input skips SetDNS and writes an empty NameServer value
             ' straight to the registry. Exit Try then continues after End Try.
@@ -635,8 +635,8 @@ Partial Public Class Form1
                 Me.Cursor = Cursors.Default
                 Exit Try
             Else
-                v_ipaddress = Replace(dnsservers.Text, " ", "")
-                arr_srch_addr = Split(v_ipaddress, ",")
+                dnsServerList = Replace(dnsservers.Text, " ", "")
+                arr_srch_addr = Split(dnsServerList, ",")
                 ' Every entry must pass before anything is written. The first invalid one aborts
                 ' the whole update.
                 For counter = 0 To (arr_srch_addr.Length - 1)
@@ -647,7 +647,7 @@ Partial Public Class Form1
                         Exit Sub
                     End If
                 Next
-                SetDNS(v_ipaddress)
+                SetDNS(dnsServerList)
             End If
 
         Catch ex As Exception

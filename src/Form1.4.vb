@@ -75,11 +75,11 @@ Partial Public Class Form1
             ' EnableDHCP runs on its own thread so that a call which has not returned after 5
             ' seconds is aborted instead of holding the form. The form still waits about 6 seconds
             ' in total before it reconnects.
-            Dim t2 As New Threading.Thread(AddressOf SetDHCP)
-            t2.Start()
+            Dim dhcpThread As New Threading.Thread(AddressOf SetDHCP)
+            dhcpThread.Start()
             Thread.Sleep(5000)
-            If t2.IsAlive Then
-                t2.Abort()
+            If dhcpThread.IsAlive Then
+                dhcpThread.Abort()
             End If
             Thread.Sleep(1000)
             ' The adapter may now have a new address, so the session is reopened before the fields
@@ -190,9 +190,9 @@ Partial Public Class Form1
     Private Sub CreateStaticScript()
         ' creates an IP script and places c:\static.vbs on the workstation
         Dim SCRIPT As System.IO.StreamWriter
-        Dim scripted As String = My.Application.Info.DirectoryPath & "\static.vbs"
+        Dim scriptPath As String = My.Application.Info.DirectoryPath & "\static.vbs"
         ' False overwrites any earlier script instead of appending to it.
-        SCRIPT = New System.IO.StreamWriter(scripted, False)
+        SCRIPT = New System.IO.StreamWriter(scriptPath, False)
         ' With on error resume next, a failing EnableStatic or SetGateways does not stop the
         ' script, and no error reaches this form.
         SCRIPT.WriteLine("on error resume next")
@@ -219,7 +219,7 @@ Partial Public Class Form1
         Try
             ' The copy goes through the administrative c$ share and overwrites any script left
             ' from an earlier run.
-            System.IO.File.Copy(scripted, "\\" & pc.Name & "\c$\static.vbs", True)
+            System.IO.File.Copy(scriptPath, "\\" & pc.Name & "\c$\static.vbs", True)
         Catch ex As Exception
             Panel2.Text = "msgbox failed"
             WriteLog(pc.Name & " - message - file copy failed: " & ex.Message)
@@ -557,18 +557,18 @@ Partial Public Class Form1
         Try
             Dim svc As ManagementObject
             Dim colsvc As ManagementObjectCollection
-            Dim service As ManagementBaseObject
+            Dim outParams As ManagementBaseObject
             colsvc = wmi.wmiQuery("SELECT name FROM Win32_Service Where Name ='" & Replace(Replace(servicename, "\", "\\"), "'", "\'") & "'")
             If colsvc Is Nothing Then
                 LostConnection()
                 Return -1
             End If
             For Each svc In colsvc
-                service = svc.InvokeMethod(sMethod, Nothing, Nothing)
+                outParams = svc.InvokeMethod(sMethod, Nothing, Nothing)
                 Thread.Sleep(500)
                 ' This is the WMI result code, where 0 means success. If no service has this name,
                 ' the loop never runs and -1 is returned.
-                outp = service.Properties("ReturnValue").Value
+                outp = outParams.Properties("ReturnValue").Value
             Next
         Catch ex As Exception
             outP = -1

@@ -276,10 +276,10 @@ Partial Public Class Form1
         'use a WMI query to get process info
         Dim P As ManagementObject          'wmi objects
         Dim rowProc As DataRow
-        Dim objProcectCollection As ManagementObjectCollection = wmi.wmiQuery("SELECT Name, ProcessID, WorkingSetSize, ExecutablePath, KernelModeTime, UserModeTime FROM Win32_Process")
+        Dim objProcessCollection As ManagementObjectCollection = wmi.wmiQuery("SELECT Name, ProcessID, WorkingSetSize, ExecutablePath, KernelModeTime, UserModeTime FROM Win32_Process")
 
         'if WMI query fails, assume connection lost.
-        If objProcectCollection Is Nothing Then
+        If objProcessCollection Is Nothing Then
             LostConnection()
             ' ProcDataTable already exists with its columns, so leaving here makes the completed
             ' handler show an empty list.
@@ -287,7 +287,7 @@ Partial Public Class Form1
         End If
 
         'Process WMI objects and write data to processes datagrid
-        For Each P In objProcectCollection
+        For Each P In objProcessCollection
             rowProc = ProcDataTable.NewRow
             With rowProc
                 .Item("Name") = CType(P("Name"), String)
@@ -351,9 +351,9 @@ Partial Public Class Form1
     Sub FillProcessListView()
         ListView_Processes.Items.Clear()
 
-        Dim lvSubB As Integer
+        Dim imageIndex As Integer
         Dim lvdata As ListViewItem
-        Dim backcolor As Color
+        Dim itemForeColor As Color
 
         ' DBNull cannot be converted to String for the ListViewItem, so each empty field gets a
         ' default before the row is used.
@@ -366,16 +366,16 @@ Partial Public Class Form1
             If row(3) Is System.DBNull.Value Then row(3) = String.Empty  '3 Exec path
             If row(4) Is System.DBNull.Value Then row(4) = 0             '4 CPU
 
-            backcolor = Color.Black
+            itemForeColor = Color.Black
             ' Image index 2 marks the three protected system processes, and 1 marks every other
             ' process.
-            lvSubB = 1
+            imageIndex = 1
             If row(0).ToLower() = "system" Or row(0).ToLower() = "csrss.exe" Or row(0).ToLower() = "system idle process" Then
-                lvSubB = 2
+                imageIndex = 2
             End If
 
             'data grid data
-            lvdata = New ListViewItem(New String() {row(0), row(1), row(2), row(3), row(4)}, lvSubB, backcolor, Color.WhiteSmoke, New Font("Microsoft Sans Serif", 7.5))
+            lvdata = New ListViewItem(New String() {row(0), row(1), row(2), row(3), row(4)}, imageIndex, itemForeColor, Color.WhiteSmoke, New Font("Microsoft Sans Serif", 7.5))
             ListView_Processes.Items.Add(lvdata)
         Next
 
@@ -417,14 +417,14 @@ Partial Public Class Form1
     'this kills the process by via wmi by process id
     Protected Friend Function WMI_Kill_Process(ByVal PID As Integer) As Boolean
         Try
-            Dim pom As ManagementObject          'wmi objects
+            Dim objProcess As ManagementObject   'wmi objects
             ' Win32_Process.Handle holds the process id as a string. True is returned only for
             ' exactly one match and means Terminate was sent, not that the process ended, which is
             ' why the caller polls. Any exception gives False.
             Dim objProcessCol As ManagementObjectCollection = wmi.wmiQuery("SELECT * FROM Win32_Process WHERE Handle = '" & PID.ToString & "'")
             If objProcessCol.Count = 1 Then
-                For Each pom In objProcessCol
-                    pom.InvokeMethod("Terminate", Nothing)
+                For Each objProcess In objProcessCol
+                    objProcess.InvokeMethod("Terminate", Nothing)
                 Next
                 Return True
             Else

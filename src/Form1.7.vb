@@ -198,7 +198,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' Runs on the UI thread after DoWork ends, whether it finished or was cancelled.
     ''' </summary>
-    Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker_SW.RunWorkerCompleted
+    Private Sub BackgroundWorker_SW_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker_SW.RunWorkerCompleted
         'fill software listview
         FillSwListView(ShowUpdates.Checked)
         sw_Wait_Panel.Visible = False
@@ -270,9 +270,9 @@ Partial Public Class Form1
                 Dim Publisher As String = MyRegKey.OpenSubKey(regkey).GetValue("Publisher")
                 Dim InstallDate As String = MyRegKey.OpenSubKey(regkey).GetValue("InstallDate")
                 Dim installlocation As String = MyRegKey.OpenSubKey(regkey).GetValue("InstallLocation")
-                Dim uninstall As String = MyRegKey.OpenSubKey(regkey).GetValue("QuietUninstallString")
+                Dim uninstallquiet As String = MyRegKey.OpenSubKey(regkey).GetValue("QuietUninstallString")
                 Dim infourl As String = MyRegKey.OpenSubKey(regkey).GetValue("URLInfoAbout")
-                swDataTable.Rows.Add(Name, version, Publisher, InstallDate, installlocation, uninstall, infourl)
+                swDataTable.Rows.Add(Name, version, Publisher, InstallDate, installlocation, uninstallquiet, infourl)
             End If
         Next
 
@@ -633,19 +633,19 @@ Partial Public Class Form1
         Try
             MyRegKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.Users, PC.Name)
             Dim MySubKey As RegistryKey = MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers")
-            Dim strtemp As String
+            Dim connectionKey As String
             If MySubKey Is Nothing Then MyRegKey.OpenSubKey(PC.CurrentUserSID, True).CreateSubKey("Printers")
             MySubKey = MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers\Connections")
             If MySubKey Is Nothing Then MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers", True).CreateSubKey("Connections")
             ' Only the first three backslashes become commas, which matches the key names
             ' GetNetworkPrinters splits. "\\srv01\HP4" gives ",,srv01,HP4", and strTokens(2) = "srv01"
             ' is written as Server.
-            strtemp = Replace(addthisprinter.Text, "\", ",", 1, 3)
-            Dim strTokens() As String = Split(strtemp, ",")
-            MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers\Connections", True).CreateSubKey(strtemp)
+            connectionKey = Replace(addthisprinter.Text, "\", ",", 1, 3)
+            Dim strTokens() As String = Split(connectionKey, ",")
+            MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers\Connections", True).CreateSubKey(connectionKey)
             ' Provider and Server values accompany each connection key.
-            MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers\Connections\" & strtemp, True).SetValue("Provider", "win32spl.dll", RegistryValueKind.String)
-            MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers\Connections\" & strtemp, True).SetValue("Server", strTokens(2), RegistryValueKind.String)
+            MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers\Connections\" & connectionKey, True).SetValue("Provider", "win32spl.dll", RegistryValueKind.String)
+            MyRegKey.OpenSubKey(PC.CurrentUserSID & "\Printers\Connections\" & connectionKey, True).SetValue("Server", strTokens(2), RegistryValueKind.String)
         Catch ex As Exception
             ' A user hive that is not loaded (no SID key) or an unreachable registry ends here.
             MsgBox("unable to add printer")

@@ -111,7 +111,7 @@ Private sDrivesInUse As String
 
         Dim arrPrinters As Array = Nothing
         Dim subkey As String = String.Empty
-        Dim keytype As String = String.Empty
+        Dim deviceData As String = String.Empty
         Dim printerFound As Boolean = False
 
         subkey = PC.CurrentUserSID & "\Software\Microsoft\Windows NT\CurrentVersion\Devices"
@@ -123,7 +123,7 @@ Private sDrivesInUse As String
                 ' rest of its Device string. With several case-insensitive matches, the last one
                 ' wins.
                 If printer.ToLower = printername.ToLower Then
-                    keytype = CStr(RegistryKey.OpenRemoteBaseKey(RegistryHive.Users, PC.Name).OpenSubKey(subkey).GetValue(printer))
+                    deviceData = CStr(RegistryKey.OpenRemoteBaseKey(RegistryHive.Users, PC.Name).OpenSubKey(subkey).GetValue(printer))
                     printerFound = True
                 End If
             Next
@@ -134,13 +134,13 @@ Private sDrivesInUse As String
 
             Dim regKey As String
             regKey = PC.CurrentUserSID & "\Software\Microsoft\Windows NT\CurrentVersion\Windows"
-            If String.IsNullOrEmpty(keytype) = False Then
+            If String.IsNullOrEmpty(deviceData) = False Then
                 ' The Device value is "name,data". For example, \\srv\p1 with Devices data
                 ' "winspool,Ne01:" gives "\\srv\p1,winspool,Ne01:".
                 RegistryKey.OpenRemoteBaseKey(
                     RegistryHive.Users, PC.Name).OpenSubKey(
                     regKey, True).SetValue(
-                    "Device", printername & "," & keytype)
+                    "Device", printername & "," & deviceData)
             End If
             Panel2.Text = "default printer set: " & printername
 
@@ -216,15 +216,15 @@ Private sDrivesInUse As String
     End Sub
     Private Function DeleteLocalPrinter_WMI(ByVal PrinterName As String) As Boolean
         Dim objpr As ManagementObject
-        Dim objskpr As ManagementObjectCollection
+        Dim objPrinters As ManagementObjectCollection
         Dim blnResult As Boolean
-        objskpr = wmi.wmiQuery("Select * from Win32_Printer")
+        objPrinters = wmi.wmiQuery("Select * from Win32_Printer")
         ' A Nothing result means WMI is unreachable. blnResult stays False.
-        If objskpr Is Nothing Then
+        If objPrinters Is Nothing Then
             LostConnection()
         Else
             Try
-                For Each objpr In objskpr
+                For Each objpr In objPrinters
                     ' Every printer with this name, ignoring case, is deleted. True means at least
                     ' one was deleted without an exception.
                     If LCase(objpr("Name")) = LCase(PrinterName) Then objpr.Delete() : blnResult = True
