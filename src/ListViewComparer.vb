@@ -14,7 +14,8 @@ Public Class ListViewComparer
     End Sub
 
     ''' <summary>
-    ''' Form1.6.vb imports System.Data.SqlClient, so the SortOrder it passes is that enum.
+    ''' Form1.ServiceMenuAndProcesses.vb imports System.Data.SqlClient, so the SortOrder it passes
+    ''' is that enum.
     ''' </summary>
     Public Sub New(ByVal column As Integer, ByVal order As System.Data.SqlClient.SortOrder)
         Me.New(column, If(order = System.Data.SqlClient.SortOrder.Descending, SortOrder.Descending, SortOrder.Ascending))
